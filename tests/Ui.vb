@@ -1,0 +1,65 @@
+' Runs each test on one UI thread, as the program runs its screens on its main thread, and answers
+' the message boxes that the program shows, as a user would, from a timer on that thread.
+Public Module Ui
+    Private ReadOnly Work As New Concurrent.BlockingCollection(Of Action)
+    Private UiThread As Threading.Thread
+    Private WithEvents Answerer As Timer
+    Public ReadOnly Answers As New Queue(Of String)
+    Public ReadOnly Seen As New List(Of String)
+
+    ' Runs body on the UI thread and rethrows what it threw.
+    Public Sub Run(ByVal body As Action)
+        SyncLock Work
+            If UiThread Is Nothing Then
+                UiThread = New Threading.Thread(Sub()
+                                                    For Each a In Work.GetConsumingEnumerable()
+                                                        a()
+                                                    Next
+                                                End Sub)
+                UiThread.SetApartmentState(Threading.ApartmentState.STA)
+                UiThread.IsBackground = True
+                UiThread.Start()
+            End If
+        End SyncLock
+        Dim failure As Exception = Nothing
+        Dim done As New Threading.ManualResetEventSlim()
+        Work.Add(Sub()
+                     Try
+                         Answers.Clear() : Seen.Clear()
+                         If Answerer Is Nothing Then Answerer = New Timer With {.Interval = 150, .Enabled = True}
+                         body()
+                     Catch ex As Exception
+                         failure = ex
+                     Finally
+                         For Each f In Application.OpenForms.Cast(Of Form).ToList()
+                             f.Dispose()
+                         Next
+                         done.Set()
+                     End Try
+                 End Sub)
+        If Not done.Wait(TimeSpan.FromMinutes(3)) Then Throw New TimeoutException("UI thread did not finish")
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+    ' Lets the screen handle what is pending, as its message loop does.
+    Public Sub Pump(Optional ByVal times As Integer = 5)
+        For i = 1 To times
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Next
+    End Sub
+
+    ' Answers an open message box with the next queued button text (OK when none is queued).
+    Private Sub Answerer_Tick(sender As Object, e As EventArgs) Handles Answerer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType().Name <> "MessageBoxForm" Then Continue For
+            Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f)
+            Seen.Add(CStr(text))
+            Dim answer = If(Answers.Count > 0, Answers.Dequeue(), "")
+            Dim buttons = f.Controls.OfType(Of Button)().ToList()
+            Dim b = buttons.FirstOrDefault(Function(x) x.Text.Replace("&", "") = answer)
+            If b Is Nothing Then b = buttons.First()
+            b.PerformClick()
+        Next
+    End Sub
+End Module
