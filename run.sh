@@ -39,7 +39,7 @@ case "$1" in
     if [ -z "$DISPLAY" ]; then
       Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 & export DISPLAY=:99; sleep 1
     fi
-    rm -f "$ROOT/tests/results.xml"
+    rm -f "$ROOT/tests/results.xml" "$DATA"/TESTDB.*
     set +e
     mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
       "$ROOT/tests/bin/Debug/net48/TORREVAN.Tests.dll" -noappdomain -parallel none -xml "$ROOT/tests/results.xml"

@@ -1,5 +1,6 @@
 Imports System.Windows.Forms
 Imports Infragistics.Win.UltraWinGrid
+Imports ColumnStyle = Infragistics.Win.UltraWinGrid.ColumnStyle
 Imports Infragistics.Win
 Imports Infragistics.Win.Misc
 Imports Infragistics.Win.UltraWinEditors

@@ -245,7 +245,7 @@ Friend Class ItemTrans
         Dim RetString1 As String
         RetString = ""
         RetString1 = ""
-        RetString1 = MultiCompanyfilter("mih_compid", PropCompid, "mih_diviid", PropDiviid)
+        RetString1 = MultiCompanyfilter("mih_compid", PropCompid, "mih_diviid", PropDiviid, "", 0)
         If Trim(RetString1) <> "" Then
             RetString1 = " and (" & RetString1 & ")"
         End If

@@ -167,7 +167,7 @@ Module common_connection
 
     Public Function readIniValue(ByVal iniPath As String, ByVal section As String, ByVal key As String) As String
 
-        Dim strTempValue As New StringBuilder
+        Dim strTempValue As New StringBuilder(255)
         Dim intTempSize As Integer
         strTempValue.Append(Space(255))
         intTempSize = strTempValue.Capacity

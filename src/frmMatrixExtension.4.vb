@@ -6,6 +6,7 @@ Imports System.Windows.Forms
 Imports System.Data.SqlClient
 Imports Infragistics.Win
 Imports Infragistics.Win.UltraWinGrid
+Imports ColumnStyle = Infragistics.Win.UltraWinGrid.ColumnStyle
 Imports Infragistics.Win.UltraWinEditors
 Imports System.IO
 Imports Infragistics.Win.Misc

@@ -4,6 +4,7 @@ Imports System.Drawing
 Imports Infragistics
 Imports Infragistics.Win
 Imports Infragistics.Win.UltraWinGrid
+Imports ColumnStyle = Infragistics.Win.UltraWinGrid.ColumnStyle
 Imports Infragistics.Win.UltraWinDataSource
 Imports Infragistics.Win.UltraWinEditors
 

@@ -286,4 +286,99 @@ Partial Public Class frmUpdate
     Private Sub grdData_InitializeLayout(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeLayoutEventArgs) Handles grdData.InitializeLayout
 
     End Sub
+
+    ''' <summary>
+    ''' Saves the edits. A changed row is drawn LavenderBlush and a changed cell in blue (see
+    ''' grdData_AfterCellUpdate); of those cells only the bulk-updatable ones are written, to
+    ''' Mst_TableName where Mst_MainCol is the row's key, all in one transaction. Customer and
+    ''' distributor rows also go to the accounts component, whose transaction ends with this one.
+    ''' </summary>
+    Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
+        Dim changedRows As New List(Of Infragistics.Win.UltraWinGrid.UltraGridRow)
+        Dim accObj As Boolean = False
+        Try
+            ' Commits the cell being edited. If its validation refuses the value, nothing is saved.
+            grdData.PerformAction(Infragistics.Win.UltraWinGrid.UltraGridAction.ExitEditMode)
+            If grdData.ActiveCell IsNot Nothing AndAlso grdData.ActiveCell.IsInEditMode Then Exit Sub
+            grdData.UpdateData()
+            For Each row As Infragistics.Win.UltraWinGrid.UltraGridRow In grdData.Rows
+                If row.Appearance.BackColor = Color.LavenderBlush Then changedRows.Add(row)
+            Next
+            If changedRows.Count = 0 Then
+                MsgBox("No changes found to save" & Space(25), MsgBoxStyle.Information, "MELLANIA Bulk Update")
+                grdData.Focus()
+                Exit Sub
+            End If
+
+            EnableDisableControls()
+            ProgBar.Maximum = changedRows.Count
+            ProgBar.Value = 0
+            ProgBar.Visible = True
+            TransactionObj = Con.BeginTransaction
+            If MstTblName.ToUpper = "MED_CUSTOMER_MAST" Or MstTblName.ToUpper = "MED_DISTRIBUTOR_MAST" Then
+                CreateAccObject()
+                accObj = True
+            End If
+            For Each row As Infragistics.Win.UltraWinGrid.UltraGridRow In changedRows
+                Dim cmd As Object = Con.getCommand()
+                cmd.Transaction = TransactionObj
+                Dim setList As String = ""
+                Dim n As Integer = 0
+                For Each cell As Infragistics.Win.UltraWinGrid.UltraGridCell In row.Cells
+                    If cell.Appearance.ForeColor <> Color.Blue Then Continue For
+                    Dim col As String = cell.Column.Key
+                    If hshCategName.ContainsKey(col) Then col = Trim(hshCategName(col))
+                    If Not hshcol.ContainsKey(col) OrElse hshIsbulkupdate(col) = 0 Then Continue For
+                    setList = setList & IIf(setList = "", "", ",") & hshcol(col) & "=@p" & n
+                    cmd.Parameters.AddWithValue("@p" & n, QryParamValue(col, cell.Value))
+                    n = n + 1
+                Next
+                If n > 0 Then
+                    cmd.CommandText = "update " & MstTblName & " set " & setList & " where " & MstMainCol & "=@key"
+                    cmd.Parameters.AddWithValue("@key", row.Cells(PrmKey).Value)
+                    cmd.ExecuteNonQuery()
+                    ' The accounts component reads the row just written, inside this transaction.
+                    If accObj AndAlso Call_AccDLL_Led(row.Cells(PrmKey).Value) = False Then
+                        Throw New Exception(Trac_ledger_modification_error)
+                    End If
+                End If
+                ProgBar.Value = ProgBar.Value + 1
+            Next
+            Con.CommitTransaction(TransactionObj)
+            TransactionObj = Nothing
+            If accObj Then AccountsDLL.Commit_Trans()
+            accObj = False
+            MsgBox("Details saved" & Space(25), MsgBoxStyle.Information, "MELLANIA Bulk Update")
+            RefreshData()
+        Catch ex As Exception
+            ' The grid is not refreshed, so the user's edits stay on screen, still marked.
+            If TransactionObj IsNot Nothing Then Con.RollbackTransaction(TransactionObj)
+            TransactionObj = Nothing
+            If accObj AndAlso AccountsDLL IsNot Nothing Then AccountsDLL.Rollback_Trans()
+            MsgBox("Save failed" & vbNewLine & ex.Message, MsgBoxStyle.Critical, "MELLANIA Bulk Update")
+            WriteErrorLog(ex.Message, True, "frmUpdate", "btnUpdate_Click", False, "")
+        Finally
+            ProgBar.Visible = False
+            If btnUpdate.Enabled = False Then EnableDisableControls()
+            grdData.Focus()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The parameter value of a cell for the Save, by the rules of FormatQryValue: DBNull is NULL,
+    ''' an empty Int or Money is 0, Text is a string and Date a date. Other values pass unchanged.
+    ''' </summary>
+    Private Function QryParamValue(ByVal col As String, ByVal Val As Object) As Object
+        If Val Is Nothing OrElse IsDBNull(Val) Then Return DBNull.Value
+        Dim strDtype As String = hshDtype(col).ToString().ToUpper
+        If strDtype = "INT" Or strDtype = "MONEY" Then
+            If Val.ToString = "" Then Return 0
+            Return Val
+        ElseIf strDtype = "TEXT" Then
+            Return Val.ToString
+        ElseIf strDtype = "DATE" Then
+            Return CDate(Val)
+        End If
+        Return Val
+    End Function
 End Class

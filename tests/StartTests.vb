@@ -1,8 +1,8 @@
 ' The start of the program: main's own sequence of settings, components and connection.
 Public Class StartTests
-    Friend Shared Sub StartAs(ByVal mstPk As Integer, Optional ByVal vertId As Integer = 1)
+    Friend Shared Sub StartAs(ByVal masterPk As Integer, Optional ByVal vertical As Integer = 1)
         ' The values SetVariables takes from the 11 arguments.
-        DBName = "TESTDB" : MStPk = mstPk : VertID = vertId : EditionShortName = "PRO" : ProdName = "RPOS7"
+        DBName = "TESTDB" : MStPk = masterPk : VertID = vertical : EditionShortName = "PRO" : ProdName = "RPOS7"
         EmpID = 1 : COMPID = 1 : DIVIID = 1 : LOCAID = 1 : IsItServiceUser = 0 : IsGSTupdateTemplate = False
         InitApplicationPrep(ProdName)
         Assert.True(initializeConnectionObject(ProdName))

@@ -1,11 +1,10 @@
 /* Stand-in for the INI-file calls of Windows' kernel32.dll (the one non-VB file of the project).
    Built into libkernel32.so beside TORREVAN.exe so that Mono finds the calls that the code
-   declares from "kernel32": GetPrivateProfileString (Declare Auto: UTF-8 on Mono) and
-   WritePrivateProfileStringW (Declare Unicode: UTF-16). Windows behaviour: sections and keys
+   declares from "kernel32": GetPrivateProfileString and WritePrivateProfileStringW, whose
+   strings Mono passes as UTF-8 (Declare Auto and Declare Unicode alike). Windows behaviour: sections and keys
    are matched without regard to case, values are trimmed, the default is given when absent,
    the copy is cut to the buffer, and writing creates the file, section or key. */
 #include <ctype.h>
-#include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -76,28 +75,11 @@ int GetPrivateProfileString(const char *app, const char *key, const char *def, c
     return n;
 }
 
-static char *from_utf16(const uint16_t *w) {
-    size_t n = 0, i, o = 0;
-    char *s;
-    if (!w) return NULL;
-    while (w[n]) n++;
-    s = malloc(n * 3 + 1);
-    for (i = 0; i < n; i++) {
-        unsigned c = w[i];
-        if (c < 0x80) s[o++] = (char)c;
-        else if (c < 0x800) { s[o++] = 0xC0 | (c >> 6); s[o++] = 0x80 | (c & 0x3F); }
-        else { s[o++] = 0xE0 | (c >> 12); s[o++] = 0x80 | ((c >> 6) & 0x3F); s[o++] = 0x80 | (c & 0x3F); }
-    }
-    s[o] = 0;
-    return s;
-}
-
-int WritePrivateProfileStringW(const uint16_t *wapp, const uint16_t *wkey, const uint16_t *wval, const uint16_t *wfile) {
-    char *app = from_utf16(wapp), *key = from_utf16(wkey), *val = from_utf16(wval), *file = from_utf16(wfile);
+int WritePrivateProfileStringW(const char *app, const char *key, const char *val, const char *file) {
     char *path = unix_path(file), *text = read_file(path), *copy, *line, *save = NULL;
     FILE *f;
     int in = 0, done = 0, seen = 0;
-    if (!app || !(f = fopen(path, "wb"))) { free(app); free(key); free(val); free(file); free(path); free(text); return 0; }
+    if (!app || !(f = fopen(path, "wb"))) { free(path); free(text); return 0; }
     copy = text ? text : strdup("");
     for (line = strtok_r(copy, "\r\n", &save); line; line = strtok_r(NULL, "\r\n", &save)) {
         char *l = trim(line), *eq;
@@ -128,6 +110,6 @@ int WritePrivateProfileStringW(const uint16_t *wapp, const uint16_t *wkey, const
         fprintf(f, "%s=%s\r\n", key, val);
     }
     fclose(f);
-    free(copy); free(app); free(key); free(val); free(file); free(path);
+    free(copy); free(path);
     return 1;
 }
