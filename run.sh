@@ -36,8 +36,10 @@ case "$1" in
     dotnet build "$ROOT/tests/TORREVAN.Tests.vbproj" -nologo -v q
     start_sqlserver
     write_registry
+    export SQLSTUB_PORT=$PORT
     if [ -z "$DISPLAY" ]; then
       Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 & export DISPLAY=:99; sleep 1
+      openbox >/dev/null 2>&1 & sleep 1
     fi
     rm -f "$ROOT/tests/results.xml" "$DATA"/TESTDB.*
     set +e

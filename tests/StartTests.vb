@@ -6,6 +6,8 @@ Public Class StartTests
         EmpID = 1 : COMPID = 1 : DIVIID = 1 : LOCAID = 1 : IsItServiceUser = 0 : IsGSTupdateTemplate = False
         InitApplicationPrep(ProdName)
         Assert.True(initializeConnectionObject(ProdName))
+        ' run.sh test may start its own SQL Server stand-in on another port.
+        If Environ("SQLSTUB_PORT") <> "" Then OverrideDatasourceName("127.0.0.1," & Environ("SQLSTUB_PORT"))
         Con = New classConnection(DBName)
     End Sub
 
