@@ -226,7 +226,7 @@ Namespace Infragistics.Win.UltraWinGrid
         Public Property AutoFitStyle As AutoFitStyle
         Public Property NewColumnLoadStyle As NewColumnLoadStyle
 
-        ''' <summary>Puts the layout settings back to their defaults (the columns stay).</summary>
+        ''' <summary>Puts the layout settings and value lists back to their defaults (the columns stay).</summary>
         Public Sub Reset()
             mOverride = New UltraGridOverride() With {.Grid = Grid}
             Appearance = New Appearance()
@@ -241,6 +241,7 @@ Namespace Infragistics.Win.UltraWinGrid
             BorderStyle = UIElementBorderStyle.Default
             AutoFitStyle = AutoFitStyle.None
             UseFixedHeaders = False
+            mValueLists.Clear()
             For Each b As UltraGridBand In mBands
                 b.ResetSettings()
             Next
