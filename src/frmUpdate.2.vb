@@ -196,10 +196,10 @@ Partial Public Class frmUpdate
         Try
 
             If grdData.Rows.Count > 0 Then
-                ' CodeBase is a URI, so the directory comes back as "file:\..." and the prefix is
-                ' stripped to get a plain path.
+                ' CodeBase is a URI, so the directory comes back as "file:\..." ("file:/..." on Mono)
+                ' and the prefix is stripped to get a plain path.
                 Dim folderName As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
-                folderName = folderName.Replace("file:\", "")
+                folderName = folderName.Replace("file:\", "").Replace("file:", "")
                 Dim filename As String
                 ' Ticks give each save its own file name, so the saves do not overwrite each
                 ' other.
