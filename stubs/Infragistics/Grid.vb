@@ -1311,6 +1311,8 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
             mGrid.HandleKeyPress(e)
+            ' A character left unhandled after the handler began editing goes on to the editor.
+            If Not e.Handled AndAlso Not Char.IsControl(e.KeyChar) AndAlso mGrid.EditBox IsNot Nothing Then mGrid.EditBox.SelectedText = e.KeyChar
             e.Handled = True
         End Sub
 
