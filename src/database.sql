@@ -508,7 +508,8 @@ GO
 -- Item master (1): one attribute per kind. Category columns read med_category_dtl (Col_SQL);
 -- 'Season' is a disabled category (no column), 'Web Name' shows through the activated menu
 -- group 501, 'Loyalty Points' is hidden (edition off, menu group not activated), the tax codes
--- belong to vertical 44 only.
+-- belong to vertical 44 only. Company and division columns are named in lower case, as the
+-- screen compares them to lock them.
 INSERT INTO getMasterAttributes (Attrib_pk, Mst_pk, vert_fk, taborder, attriborder, COL_USERORDER, Col_Name, Col_Caption,
     Col_DisplayType, COl_Datatype, Col_Display_Pattern, Col_Length, Col_MaxVal, Col_UniqID, Col_AllowNull, Col_AllCaps,
     Col_Editable, Col_NoDuplicates, Col_ListItems, Col_SQL, Col_ListID, Col_ListCol, Col_LockInEdit, COL_DONTALLOWSPLCHAR,
@@ -530,8 +531,8 @@ INSERT INTO getMasterAttributes (Attrib_pk, Mst_pk, vert_fk, taborder, attribord
 (115, 1, 0, 2, 7, 15, 'MIH_HSN_CODE', 'HSN Code', 'Text', 'Text', NULL, 8, 0, 'N', 'Y', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 0, 0, 1, 1, NULL, 1, 0),
 (116, 1, 0, 2, 8, 16, 'MIH_REMARKS', 'Remarks', 'Text', 'Text', NULL, 100, 0, 'N', 'Y', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 1, 0, 1, 0, NULL, 1, 0),
 (117, 1, 0, 3, 1, 17, 'MIH_ITEM_MFR_CODE', 'Manufacturer', 'LOV', 'Int', NULL, 10, 0, 'N', 'Y', 'N', 'Y', 'N', NULL, 'select mmm_mfr_code,mmm_mfr_name from med_mfr_mast', 'mmm_mfr_code', 'mmm_mfr_name', 0, 0, 0, 1, 0, NULL, 1, 0),
-(118, 1, 0, 3, 2, 18, 'MIH_COMPID', 'Company Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select mc_id,mc_name from med_company', 'mc_id', 'mc_name', 0, 0, 0, 1, 0, NULL, 1, 0),
-(119, 1, 0, 3, 3, 19, 'MIH_DIVIID', 'Division Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select md_id,md_name from med_division', 'md_id', 'md_name', 0, 0, 0, 1, 0, NULL, 1, 0),
+(118, 1, 0, 3, 2, 18, 'mih_compid', 'Company Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select mc_id,mc_name from med_company', 'mc_id', 'mc_name', 0, 0, 0, 1, 0, NULL, 1, 0),
+(119, 1, 0, 3, 3, 19, 'mih_diviid', 'Division Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select md_id,md_name from med_division', 'md_id', 'md_name', 0, 0, 0, 1, 0, NULL, 1, 0),
 (120, 1, 0, 4, 1, 20, 'MIH_CATEGORY_1', 'Category 1', 'LOV', 'Int', NULL, 10, 0, 'N', 'Y', 'N', 'Y', 'N', NULL, 'select mcd_cat_code,mcd_cat_name from med_category_dtl where mcd_cat_aname=''MIH_CATEGORY_1'' and mcd_type_code=', 'mcd_cat_code', 'mcd_cat_name', 0, 0, 0, 1, 0, NULL, 1, 0),
 (121, 1, 0, 4, 2, 21, 'MIH_CATEGORY_2', 'Category 2', 'LOV', 'Int', NULL, 10, 0, 'N', 'Y', 'N', 'Y', 'N', NULL, 'select mcd_cat_code,mcd_cat_name from med_category_dtl where mcd_type_code=<<VERTICALID>> and mcd_cat_aname=''MIH_CATEGORY_2''', 'mcd_cat_code', 'mcd_cat_name', 0, 0, 0, 1, 0, NULL, 1, 0),
 (122, 1, 0, 4, 3, 22, 'MIH_CATEGORY_3', 'Category 3', 'LOV', 'Int', NULL, 10, 0, 'N', 'Y', 'N', 'Y', 'N', NULL, 'select mcd_cat_code,mcd_cat_name from med_category_dtl where mcd_cat_aname=''MIH_CATEGORY_3'' and mcd_type_code=', 'mcd_cat_code', 'mcd_cat_name', 0, 0, 0, 1, 0, NULL, 1, 0),
@@ -549,8 +550,8 @@ INSERT INTO getMasterAttributes (Attrib_pk, Mst_pk, vert_fk, taborder, attribord
 (305, 3, 0, 1, 5, 5, 'MCM_CUST_CREDIT_LIMIT', 'Credit Limit', 'Text', 'Money', '0.00', 12, 9999999.99, 'N', 'Y', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 0, 0, 1, 0, NULL, 1, 0),
 (306, 3, 0, 1, 6, 6, 'MCM_CREDIT_DAYS', 'Credit Days', 'Text', 'Int', NULL, 3, 365, 'N', 'Y', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 0, 0, 1, 0, NULL, 1, 0),
 (307, 3, 0, 1, 7, 7, 'MCM_CUST_STATUS', 'Status', 'List', 'Text', NULL, 1, 0, 'N', 'N', 'N', 'Y', 'N', 'A~Active,I~Inactive', NULL, NULL, NULL, 0, 0, 0, 1, 0, NULL, 1, 0),
-(308, 3, 0, 1, 8, 8, 'MCM_COMPID', 'Company Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select mc_id,mc_name from med_company', 'mc_id', 'mc_name', 0, 0, 0, 1, 0, NULL, 1, 0),
-(309, 3, 0, 1, 9, 9, 'MCM_DIVIID', 'Division Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select md_id,md_name from med_division', 'md_id', 'md_name', 0, 0, 0, 1, 0, NULL, 1, 0),
+(308, 3, 0, 1, 8, 8, 'mcm_compid', 'Company Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select mc_id,mc_name from med_company', 'mc_id', 'mc_name', 0, 0, 0, 1, 0, NULL, 1, 0),
+(309, 3, 0, 1, 9, 9, 'mcm_diviid', 'Division Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select md_id,md_name from med_division', 'md_id', 'md_name', 0, 0, 0, 1, 0, NULL, 1, 0),
 -- Distributor master (11)
 (1101, 11, 0, 1, 1, 1, 'MDM_DIST_CODE', 'Code', 'Text', 'Int', NULL, 10, 999999, 'Y', 'N', 'N', 'N', 'Y', NULL, NULL, NULL, NULL, 1, 0, 1, 0, 0, NULL, 1, 0),
 (1102, 11, 0, 1, 2, 2, 'MDM_DIST_NAME', 'Name', 'Text', 'Text', NULL, 100, 0, 'N', 'N', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 0, 1, 1, 0, NULL, 1, 0),
@@ -559,8 +560,8 @@ INSERT INTO getMasterAttributes (Attrib_pk, Mst_pk, vert_fk, taborder, attribord
 (1105, 11, 0, 1, 5, 5, 'MDM_DIST_EMAIL_ID', 'E-mail', 'Text', 'Text', NULL, 60, 0, 'N', 'Y', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 0, 0, 1, 0, NULL, 1, 0),
 (1106, 11, 0, 1, 6, 6, 'MDM_CREDITS', 'Credit Limit', 'Text', 'Money', '0.00', 12, 9999999.99, 'N', 'Y', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 0, 0, 1, 0, NULL, 1, 0),
 (1107, 11, 0, 1, 7, 7, 'MDM_DIST_CR_DAYS', 'Credit Days', 'Text', 'Int', NULL, 3, 365, 'N', 'Y', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 0, 0, 1, 0, NULL, 1, 0),
-(1108, 11, 0, 1, 8, 8, 'MDM_COMPID', 'Company Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select mc_id,mc_name from med_company', 'mc_id', 'mc_name', 0, 0, 0, 1, 0, NULL, 1, 0),
-(1109, 11, 0, 1, 9, 9, 'MDM_DIVIID', 'Division', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select md_id,md_name from med_division', 'md_id', 'md_name', 0, 0, 0, 1, 0, NULL, 1, 0),
+(1108, 11, 0, 1, 8, 8, 'mdm_compid', 'Company Name', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select mc_id,mc_name from med_company', 'mc_id', 'mc_name', 0, 0, 0, 1, 0, NULL, 1, 0),
+(1109, 11, 0, 1, 9, 9, 'mdm_diviid', 'Division', 'LOV', 'Int', NULL, 10, 0, 'N', 'N', 'N', 'Y', 'N', NULL, 'select md_id,md_name from med_division', 'md_id', 'md_name', 0, 0, 0, 1, 0, NULL, 1, 0),
 -- Employee master (109), ordered by COL_USERORDER (tab_style 1)
 (10901, 109, 0, 1, 1, 1, 'REM_EMP_ID', 'Code', 'Text', 'Int', NULL, 10, 9999, 'Y', 'N', 'N', 'N', 'Y', NULL, NULL, NULL, NULL, 1, 0, 1, 0, 0, NULL, 1, 0),
 (10902, 109, 0, 1, 2, 2, 'REM_EMP_NAME', 'Name', 'Text', 'Text', NULL, 60, 0, 'N', 'N', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, 0, 0, 1, 1, 0, NULL, 1, 0),
