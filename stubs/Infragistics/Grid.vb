@@ -641,8 +641,12 @@ Namespace Infragistics.Win.UltraWinGrid
                     ToggleCheck(mActiveCell)
                     Return True
                 Case UltraGridAction.AboveCell, UltraGridAction.BelowCell, UltraGridAction.BelowCellIntoEditMode, UltraGridAction.AboveCellIntoEditMode
-                    If mActiveCell Is Nothing Then Return False
                     Dim up As Boolean = action = UltraGridAction.AboveCell OrElse action = UltraGridAction.AboveCellIntoEditMode
+                    ' With a row but no cell active (or nothing active), the key moves by rows.
+                    If mActiveCell Is Nothing Then
+                        MoveToRow(RowStep(mActiveRow, If(up, -1, 1)))
+                        Return mActiveRow IsNot beforeRow
+                    End If
                     Dim r As UltraGridRow = RowStep(mActiveCell.Row, If(up, -1, 1))
                     If r Is Nothing Then Return False
                     MoveTo(r.Cells(mActiveCell.Column))
