@@ -33,6 +33,10 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly mTextBox As EditTextBox
         Private ReadOnly mCombo As EditComboBox
         Private mEditControl As Control
+        ' the calendar a date cell's date is picked from
+        Private ReadOnly mCalendar As New MonthCalendar With {.MaxSelectionCount = 1}
+        Private mCalDrop As ToolStripDropDown
+        Private mCalFormat As String
 
         Public Event InitializeLayout As EventHandler(Of InitializeLayoutEventArgs)
         Public Event BeforeCellUpdate As EventHandler(Of BeforeCellUpdateEventArgs)
@@ -424,6 +428,32 @@ Namespace Infragistics.Win.UltraWinGrid
             Return True
         End Function
 
+        ''' <summary>A cell edited with a date editor: picks its date from a calendar dropped down below it.</summary>
+        Private Sub DropDownCalendar()
+            If Not EnterEditMode() OrElse mEditControl IsNot mTextBox Then Return
+            Dim format As String = If(CType(mEditCell.EditorComponent, UltraWinEditors.UltraDateTimeEditor).FormatString, "d")
+            If mCalDrop Is Nothing Then
+                mCalDrop = New ToolStripDropDown With {.Padding = Padding.Empty}
+                mCalDrop.Items.Add(New ToolStripControlHost(mCalendar) With {.Padding = Padding.Empty, .Margin = Padding.Empty})
+                AddHandler mCalendar.DateSelected, Sub(s, a)
+                                                       mCalDrop.Close()
+                                                       If mEditControl Is mTextBox Then mTextBox.Text = a.Start.ToString(mCalFormat, Globalization.CultureInfo.InvariantCulture)
+                                                   End Sub
+                AddHandler mCalDrop.Closed, Sub(s, a) BeginInvoke(New MethodInvoker(AddressOf CalendarClosed))
+            End If
+            mCalFormat = format
+            Dim d As DateTime
+            If ParseDate(mTextBox.Text, format, d) Then mCalendar.SetDate(d)
+            mCalDrop.Show(mTextBox.PointToScreen(New Point(0, mTextBox.Height)))
+        End Sub
+
+        ' The keyboard comes back to the cell's editor once the calendar is closed (Mono's drop-down
+        ' keeps the keyboard after Close until it is told it is no longer keyboard-active).
+        Private Sub CalendarClosed()
+            GetType(ToolStrip).GetProperty("KeyboardActive", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.SetValue(mCalDrop, False, Nothing)
+            If mEditControl IsNot Nothing Then mEditControl.Focus()
+        End Sub
+
         ''' <summary>Opens the value list of the cell being edited (BeforeCellListDropDown may cancel).</summary>
         Friend Sub DropDownList()
             If mEditCell Is Nothing OrElse mEditControl IsNot mCombo Then Return
@@ -731,11 +761,16 @@ Namespace Infragistics.Win.UltraWinGrid
         ''' <summary>Called when filter conditions change: filters rows again.</summary>
         Friend Sub FiltersChanged()
             mRows.ApplyFilters()
+            ' Between BeginUpdate and EndUpdate a row filtered out stays active until the update ends.
+            If mUpdating = 0 Then DropHiddenActiveRow()
+            RequestSync(False)
+        End Sub
+
+        Private Sub DropHiddenActiveRow()
             If mActiveRow IsNot Nothing AndAlso Not mActiveRow.IsVisible AndAlso Not mActiveRow.IsFilterRow Then
                 mActiveRow = Nothing
                 mActiveCell = Nothing
             End If
-            RequestSync(False)
         End Sub
 
         ' ------------------------------------------------------------ updating the view
@@ -750,7 +785,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Public Sub EndUpdate(invalidate As Boolean)
             If mUpdating > 0 Then mUpdating -= 1
-            If mUpdating = 0 Then RequestSync(False)
+            If mUpdating = 0 Then DropHiddenActiveRow() : RequestSync(False)
         End Sub
 
         Public ReadOnly Property IsUpdating As Boolean
@@ -1135,6 +1170,10 @@ Namespace Infragistics.Win.UltraWinGrid
                 PerformAction(UltraGridAction.ToggleDropdown)
                 Return True
             End If
+            If e.KeyCode = Keys.Down AndAlso e.Alt AndAlso mActiveCell IsNot Nothing AndAlso TypeOf mActiveCell.EditorComponent Is UltraWinEditors.UltraDateTimeEditor Then
+                DropDownCalendar()
+                Return True
+            End If
             ' In a drop-down, Up and Down move through the list.
             If (state And UltraGridState.IsDroppedDown) <> 0 AndAlso (e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down OrElse e.KeyCode = Keys.Enter) Then Return False
             If e.KeyCode = Keys.Enter AndAlso mEditCell IsNot Nothing AndAlso mEditCell.Row.IsFilterRow Then
@@ -1147,7 +1186,13 @@ Namespace Infragistics.Win.UltraWinGrid
         End Function
 
         Friend Sub HandleKeyPress(e As KeyPressEventArgs)
+            Dim wasEditing As Boolean = mEditCell IsNot Nothing
             OnKeyPress(e)
+            ' A KeyPress handler that entered edit mode and left the key unhandled: the key goes to the editor.
+            If Not e.Handled AndAlso Not wasEditing AndAlso mEditControl Is mTextBox AndAlso Not Char.IsControl(e.KeyChar) Then
+                mTextBox.SelectedText = e.KeyChar
+                e.Handled = True
+            End If
             If e.Handled OrElse mEditCell IsNot Nothing Then Return
             ' Typing on a cell that is not being edited starts editing with that character.
             If Char.IsControl(e.KeyChar) OrElse mActiveCell Is Nothing Then Return

@@ -460,7 +460,8 @@ Namespace Infragistics.Win.UltraWinGrid
     End Class
 
     Public Class BandHeader
-        Public Property Height As Integer
+        ' The height of a one-line header, as callers size their grids by it.
+        Public Property Height As Integer = 20
         Public Property Caption As String
         Public Property Appearance As New Appearance()
     End Class
