@@ -292,6 +292,7 @@ Public Class frmItemTranHistory
                         ClsBus.PropBarType = tmpItem("Type")
                         ClsBus.PropBarCode = GrdHdr.ActiveRow.Cells(1).Text.Trim
                         If tmpItem.ContainsKey("ROWID") Then ClsBus.PropRowID = tmpItem("ROWID")
+                        ClsBus.PropItemCode = tmpItem("CODE")
                         tmpItem.Clear()
                         LoadTransactions()
                     Else

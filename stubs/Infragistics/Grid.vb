@@ -239,10 +239,9 @@ Namespace Infragistics.Win.UltraWinGrid
             Set(value As UltraGridRow)
                 If value Is mActiveRow Then Return
                 If Not ExitEditMode(False, False) Then Return
-                Dim oldCell As UltraGridCell = mActiveCell
+                ' The cell is deactivated; AfterCellActivate is raised only when a cell is activated.
                 mActiveCell = Nothing
                 ChangeActiveRow(value)
-                If oldCell IsNot Nothing Then RaiseEvent AfterCellActivate(Me, EventArgs.Empty)
                 ShowActive()
             End Set
         End Property
