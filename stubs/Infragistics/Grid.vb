@@ -1249,6 +1249,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing AndAlso mTable IsNot Nothing Then UnhookTable(mTable)
+            If disposing AndAlso mCalDrop IsNot Nothing Then mCalDrop.Dispose()
             MyBase.Dispose(disposing)
         End Sub
     End Class
