@@ -33,6 +33,10 @@ Namespace Infragistics.Win.UltraWinGrid
         Private ReadOnly mTextBox As EditTextBox
         Private ReadOnly mCombo As EditComboBox
         Private mEditControl As Control
+        ' the calendar a date cell's date is picked from
+        Private ReadOnly mCalendar As New MonthCalendar With {.MaxSelectionCount = 1}
+        Private mCalDrop As ToolStripDropDown
+        Private mCalFormat As String
 
         Public Event InitializeLayout As EventHandler(Of InitializeLayoutEventArgs)
         Public Event BeforeCellUpdate As EventHandler(Of BeforeCellUpdateEventArgs)
@@ -235,10 +239,9 @@ Namespace Infragistics.Win.UltraWinGrid
             Set(value As UltraGridRow)
                 If value Is mActiveRow Then Return
                 If Not ExitEditMode(False, False) Then Return
-                Dim oldCell As UltraGridCell = mActiveCell
+                ' The cell is deactivated; AfterCellActivate is raised only when a cell is activated.
                 mActiveCell = Nothing
                 ChangeActiveRow(value)
-                If oldCell IsNot Nothing Then RaiseEvent AfterCellActivate(Me, EventArgs.Empty)
                 ShowActive()
             End Set
         End Property
@@ -423,6 +426,32 @@ Namespace Infragistics.Win.UltraWinGrid
             If dropDown AndAlso mEditControl Is mCombo Then DropDownList()
             Return True
         End Function
+
+        ''' <summary>A cell edited with a date editor: picks its date from a calendar dropped down below it.</summary>
+        Private Sub DropDownCalendar()
+            If Not EnterEditMode() OrElse mEditControl IsNot mTextBox Then Return
+            Dim format As String = If(CType(mEditCell.EditorComponent, UltraWinEditors.UltraDateTimeEditor).FormatString, "d")
+            If mCalDrop Is Nothing Then
+                mCalDrop = New ToolStripDropDown With {.Padding = Padding.Empty}
+                mCalDrop.Items.Add(New ToolStripControlHost(mCalendar) With {.Padding = Padding.Empty, .Margin = Padding.Empty})
+                AddHandler mCalendar.DateSelected, Sub(s, a)
+                                                       mCalDrop.Close()
+                                                       If mEditControl Is mTextBox Then mTextBox.Text = a.Start.ToString(mCalFormat, Globalization.CultureInfo.InvariantCulture)
+                                                   End Sub
+                AddHandler mCalDrop.Closed, Sub(s, a) BeginInvoke(New MethodInvoker(AddressOf CalendarClosed))
+            End If
+            mCalFormat = format
+            Dim d As DateTime
+            If ParseDate(mTextBox.Text, format, d) Then mCalendar.SetDate(d)
+            mCalDrop.Show(mTextBox.PointToScreen(New Point(0, mTextBox.Height)))
+        End Sub
+
+        ' The keyboard comes back to the cell's editor once the calendar is closed (Mono's drop-down
+        ' keeps the keyboard after Close until it is told it is no longer keyboard-active).
+        Private Sub CalendarClosed()
+            GetType(ToolStrip).GetProperty("KeyboardActive", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.SetValue(mCalDrop, False, Nothing)
+            If mEditControl IsNot Nothing Then mEditControl.Focus()
+        End Sub
 
         ''' <summary>Opens the value list of the cell being edited (BeforeCellListDropDown may cancel).</summary>
         Friend Sub DropDownList()
@@ -641,8 +670,12 @@ Namespace Infragistics.Win.UltraWinGrid
                     ToggleCheck(mActiveCell)
                     Return True
                 Case UltraGridAction.AboveCell, UltraGridAction.BelowCell, UltraGridAction.BelowCellIntoEditMode, UltraGridAction.AboveCellIntoEditMode
-                    If mActiveCell Is Nothing Then Return False
                     Dim up As Boolean = action = UltraGridAction.AboveCell OrElse action = UltraGridAction.AboveCellIntoEditMode
+                    ' With a row but no cell active (or nothing active), the key moves by rows.
+                    If mActiveCell Is Nothing Then
+                        MoveToRow(RowStep(mActiveRow, If(up, -1, 1)))
+                        Return mActiveRow IsNot beforeRow
+                    End If
                     Dim r As UltraGridRow = RowStep(mActiveCell.Row, If(up, -1, 1))
                     If r Is Nothing Then Return False
                     MoveTo(r.Cells(mActiveCell.Column))
@@ -727,11 +760,16 @@ Namespace Infragistics.Win.UltraWinGrid
         ''' <summary>Called when filter conditions change: filters rows again.</summary>
         Friend Sub FiltersChanged()
             mRows.ApplyFilters()
+            ' Between BeginUpdate and EndUpdate a row filtered out stays active until the update ends.
+            If mUpdating = 0 Then DropHiddenActiveRow()
+            RequestSync(False)
+        End Sub
+
+        Private Sub DropHiddenActiveRow()
             If mActiveRow IsNot Nothing AndAlso Not mActiveRow.IsVisible AndAlso Not mActiveRow.IsFilterRow Then
                 mActiveRow = Nothing
                 mActiveCell = Nothing
             End If
-            RequestSync(False)
         End Sub
 
         ' ------------------------------------------------------------ updating the view
@@ -746,7 +784,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Public Sub EndUpdate(invalidate As Boolean)
             If mUpdating > 0 Then mUpdating -= 1
-            If mUpdating = 0 Then RequestSync(False)
+            If mUpdating = 0 Then DropHiddenActiveRow() : RequestSync(False)
         End Sub
 
         Public ReadOnly Property IsUpdating As Boolean
@@ -1131,6 +1169,10 @@ Namespace Infragistics.Win.UltraWinGrid
                 PerformAction(UltraGridAction.ToggleDropdown)
                 Return True
             End If
+            If e.KeyCode = Keys.Down AndAlso e.Alt AndAlso mActiveCell IsNot Nothing AndAlso TypeOf mActiveCell.EditorComponent Is UltraWinEditors.UltraDateTimeEditor Then
+                DropDownCalendar()
+                Return True
+            End If
             ' In a drop-down, Up and Down move through the list.
             If (state And UltraGridState.IsDroppedDown) <> 0 AndAlso (e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down OrElse e.KeyCode = Keys.Enter) Then Return False
             If e.KeyCode = Keys.Enter AndAlso mEditCell IsNot Nothing AndAlso mEditCell.Row.IsFilterRow Then
@@ -1143,7 +1185,13 @@ Namespace Infragistics.Win.UltraWinGrid
         End Function
 
         Friend Sub HandleKeyPress(e As KeyPressEventArgs)
+            Dim wasEditing As Boolean = mEditCell IsNot Nothing
             OnKeyPress(e)
+            ' A KeyPress handler that entered edit mode and left the key unhandled: the key goes to the editor.
+            If Not e.Handled AndAlso Not wasEditing AndAlso mEditControl Is mTextBox AndAlso Not Char.IsControl(e.KeyChar) Then
+                mTextBox.SelectedText = e.KeyChar
+                e.Handled = True
+            End If
             If e.Handled OrElse mEditCell IsNot Nothing Then Return
             ' Typing on a cell that is not being edited starts editing with that character.
             If Char.IsControl(e.KeyChar) OrElse mActiveCell Is Nothing Then Return
@@ -1201,6 +1249,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing AndAlso mTable IsNot Nothing Then UnhookTable(mTable)
+            If disposing AndAlso mCalDrop IsNot Nothing Then mCalDrop.Dispose()
             MyBase.Dispose(disposing)
         End Sub
     End Class
