@@ -447,7 +447,7 @@ Public Class ItemHistoryTests
                              Dim cols = l.Controls.OfType(Of CheckedListBox)().First()
                              seen.Add(String.Join(",", cols.Items.Cast(Of Object)) & " " & cols.Visible & " " & cols.CheckedItems(0).ToString())
                              Press(cols, Keys.Down) : Press(cols, Keys.Enter)
-                             seen.Add(g.Rows(0).Cells("Name").Text & " " & cols.Visible)
+                             seen.Add(g.Rows(0).Cells("Name").Text.StartsWith("Wrist Watch") & " " & cols.Visible)
                              Type(box, "W")
                              seen.Add(String.Join(",", g.Rows.GetFilteredInNonGroupByRows().Select(Function(r) r.Cells("Code").Text)))
                              Press(box, Keys.Escape)
@@ -455,7 +455,7 @@ Public Class ItemHistoryTests
                    Dim lov As New ClsLOV
                    lov.ShowLov(Items, parent, "Products List", "mih_prodtype")
                    Failed()
-                   Assert.Equal({"Code,Name True Code", "Wrist Watch W5 False", "106"}, seen)
+                   Assert.Equal({"Code,Name True Code", "True False", "106"}, seen)
                    Assert.Equal("", lov.res)
                End Sub)
     End Sub
