@@ -60,4 +60,7 @@ dotnet build "$ROOT/src" -nologo -v q >/dev/null
 start_sqlserver
 write_registry
 cd "$OUT"
-exec mono TORREVAN.exe "$@"
+# Mono names another process after its runtime binary, not after its program, and the matrix
+# screen counts the processes named TORREVAN: so the program runs on a copy of mono named so.
+[ -x TORREVAN ] || cp "$(readlink -f "$(command -v mono)")" TORREVAN
+exec ./TORREVAN TORREVAN.exe "$@"

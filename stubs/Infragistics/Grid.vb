@@ -174,6 +174,8 @@ Namespace Infragistics.Win.UltraWinGrid
                 For Each dr As DataRow In mTable.Rows
                     If dr.RowState <> DataRowState.Deleted Then mRows.List.Add(New UltraGridRow(Me, dr))
                 Next
+                ' The grid follows the binding's current record, the first one after binding.
+                mActiveRow = mRows.List.FirstOrDefault()
                 HookTable(mTable)
             End If
             mNeedCols = True
