@@ -253,7 +253,7 @@ Partial Public Class frmMatrixExtension
                 ' to LoadMatrix.
                 grdhead.Rows(1).Cells(1).Value = grdnewnVw.ActiveRow.Cells(1).Value
                 grdhead.Rows(1).Cells(2).Value = grdnewnVw.ActiveRow.Cells(0).Value
-                ModWndw.Hide()
+                ModWndw.Close()
                 LoadMatrix(grdhead.Rows(1).Cells(2).Value)
                 Me.Text = "Matrix Extension"
             ElseIf e.KeyCode = Keys.Down Then

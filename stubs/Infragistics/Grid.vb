@@ -165,6 +165,8 @@ Namespace Infragistics.Win.UltraWinGrid
             bnd.Columns.List.Clear()
             bnd.SortedColumns.Clear()
             mRows = New RowsCollection(Me)
+            ' The view shows no rows of the old source until the posted sync builds the new ones.
+            mVisibleRows = New List(Of UltraGridRow)
             If mTable IsNot Nothing Then
                 For Each dc As DataColumn In mTable.Columns
                     Dim c As New UltraGridColumn(bnd, dc.ColumnName, dc.DataType, dc)
