@@ -66,6 +66,41 @@ Public Class MatrixExtensionTests
         Ui.Pump(10)
     End Sub
 
+    ' The control that has the keyboard focus (the grid's view or the box editing a cell).
+    Private Shared Function Focused(ByVal c As Control) As Control
+        For Each child As Control In c.Controls
+            If child.ContainsFocus Then Return Focused(child)
+        Next
+        Return c
+    End Function
+
+    ' Typed characters: the screen sees each first (KeyPreview), then the focused control; a text
+    ' box takes the character when nobody handled it. Enter ends the typing.
+    Private Shared Sub Type(ByVal f As frmMatrixExtension, ByVal cell As UltraGridCell, ByVal text As String)
+        f.GrdMatrix.ActiveCell = cell
+        f.GrdMatrix.Focus()
+        Ui.Pump(2)
+        For Each ch As Char In text
+            Dim e As New KeyPressEventArgs(ch)
+            Raise(f, "OnKeyPress", e)
+            If Not e.Handled Then Raise(Focused(f), "OnKeyPress", e)
+            If Not e.Handled AndAlso TypeOf Focused(f) Is TextBoxBase Then CType(Focused(f), TextBoxBase).SelectedText = e.KeyChar
+            Ui.Pump(1)
+        Next
+        Raise(Focused(f), "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Ui.Pump()
+    End Sub
+
+    Private Shared Function Cell(ByVal f As frmMatrixExtension, ByVal row As Integer, ByVal col As String) As UltraGridCell
+        Return f.GrdMatrix.Rows(row).Cells(col)
+    End Function
+
+    ' A key on a cell that is not being edited.
+    Private Shared Sub KeyOn(ByVal f As frmMatrixExtension, ByVal c As UltraGridCell, ByVal k As Keys)
+        f.GrdMatrix.ActiveCell = c
+        Key(f.GrdMatrix, k)
+    End Sub
+
     Private Shared Function Scalar(ByVal sql As String) As Object
         Return Con.GetValueFromTbl(sql, True, Nothing, 30)
     End Function
@@ -108,6 +143,161 @@ Public Class MatrixExtensionTests
                    PickItem(f, "Classic T-Shirt", "Cancel")
                    Assert.Equal(9, f.GrdMatrix.Rows.Count)
                    Assert.Equal(3, f.GrdMatrix.Rows.Cast(Of UltraGridRow)().Count(Function(r) CInt(r.Cells("IsNewRow").Value) = 0))
+               End Sub)
+    End Sub
+    ' In the category list: the ticks after each key, then Enter (or Esc) on it.
+    Private Shared Function Ticks(ByVal g As UltraGrid) As String
+        Return String.Join("", g.Rows.Cast(Of UltraGridRow)().Select(Function(r) CStr(CInt(r.Cells(0).Value))))
+    End Function
+
+    <Fact>
+    Public Sub NewCombinationsAddThePickedValuesNotYetInTheGrid()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   Dim seen As New List(Of String)
+                   OnWindow("Matrix Extension : New Combinations ",
+                            Sub(w)
+                                Dim g = GridOf(w)
+                                seen.Add(String.Join(",", g.Rows.Cast(Of UltraGridRow)().Select(Function(r) r.Cells(0).Value)))
+                                OnWindow("Select Categories",
+                                         Sub(l)
+                                             Dim lg = GridOf(l)
+                                             For Each k In {Keys.Control Or Keys.A, Keys.Control Or Keys.Shift Or Keys.A, Keys.Control Or Keys.Shift Or Keys.U, Keys.Space, Keys.Down, Keys.Space}
+                                                 Key(lg, k, False)
+                                                 seen.Add(Ticks(lg))
+                                             Next
+                                             Key(lg, Keys.Enter, False)
+                                         End Sub)
+                                g.ActiveCell = g.Rows(1).Cells(1)
+                                Key(g, Keys.Enter, False)
+                                seen.Add(CStr(g.Rows(1).Cells(1).Value))
+                                OnWindow("Select Categories", Sub(l) Key(GridOf(l), Keys.Escape, False))
+                                g.ActiveCell = g.Rows(2).Cells(1)
+                                Key(g, Keys.Enter, False)
+                                seen.Add(CStr(g.Rows(2).Cells(1).Value))
+                                w.Controls.Find("btnOk", True)(0).Select()
+                                CType(w.Controls.Find("btnOk", True)(0), Button).PerformClick()
+                            End Sub)
+                   Key(f, Keys.F3)
+                   Assert.Equal({"Brand,Colour,Size", "111", "000", "111", "011", "011", "001", "Black", ""}, seen)
+                   ' Acme, Black and every size: S and M are new, L came from stock already.
+                   Assert.Equal(6, f.GrdMatrix.Rows.Count)
+                   Assert.Contains("Classic T-Shirt|Brand:Acme|Colour:Black|Size:S", Names(f))
+                   Assert.Contains("Classic T-Shirt|Brand:Acme|Colour:Black|Size:M", Names(f))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ViewAndEditListTheItemsThatHaveCombinations()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   Dim listed As New List(Of String)
+                   OnWindow("Matrix Extension: View ", Sub(w)
+                                                          listed.AddRange(GridOf(w).Rows.Cast(Of UltraGridRow)().Select(Function(r) CStr(r.Cells(1).Value)))
+                                                          Choose(w, 1, "Running Shoe")
+                                                      End Sub)
+                   Key(f, Keys.F5)
+                   Assert.Equal({"Classic T-Shirt", "Denim Jeans", "Running Shoe"}, listed)
+                   Assert.Equal("Matrix Extension - View", f.Text)
+                   Assert.Equal({"Running Shoe|Brand:Stride|Shoe Size:7"}, Names(f))
+                   Assert.Empty(Ui.Seen)
+                   ' Nothing can be typed in view mode.
+                   Dim e As New KeyPressEventArgs("R"c)
+                   f.GrdMatrix.ActiveCell = Cell(f, 0, "Rack")
+                   Raise(f.GrdMatrix, "OnKeyPress", e)
+                   Assert.True(e.Handled)
+                   OnWindow("Matrix Extension - Edit", Sub(w) Choose(w, 1, "Denim Jeans"))
+                   Key(f, Keys.F4)
+                   Assert.Equal("Matrix Extension - Edit", f.Text)
+                   Assert.Equal({"Denim Jeans|Colour:Blue|Size:M", "Denim Jeans|Colour:Black|Size:L"}, Names(f))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CellsKeepTheirRules()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   ' Numbers: negative and fractional quantities are refused.
+                   Type(f, Cell(f, 3, "Reorder Min Qty"), "-3")
+                   Type(f, Cell(f, 3, "Reorder Min Qty"), "2.5")
+                   Assert.Equal(0, Cell(f, 3, "Reorder Min Qty").Value)
+                   Type(f, Cell(f, 3, "Reorder Max Value"), "12.5")
+                   Assert.Equal(12.5, Cell(f, 3, "Reorder Max Value").Value)
+                   Assert.Equal(1, Cell(f, 3, "Edited").Value)
+                   ' Disc type by A and P; P zeroes a value of 100 or more; Perc stays below 100;
+                   ' no value before a type.
+                   Type(f, Cell(f, 3, "Disc Value"), "5")
+                   Assert.Contains("Select Discount type and then enter value", Ui.Seen)
+                   KeyOn(f, Cell(f, 1, "Disc Type"), Keys.A)
+                   Assert.Equal("Amount", Cell(f, 1, "Disc Type").Value)
+                   Type(f, Cell(f, 1, "Disc Value"), "150")
+                   KeyOn(f, Cell(f, 1, "Disc Type"), Keys.P)
+                   Assert.Equal("Perc", Cell(f, 1, "Disc Type").Value)
+                   Assert.Equal(0.0, Cell(f, 1, "Disc Value").Value)
+                   Type(f, Cell(f, 1, "Disc Value"), "100")
+                   Key(f.GrdMatrix, Keys.Escape)
+                   Assert.Equal(0.0, Cell(f, 1, "Disc Value").Value)
+                   Type(f, Cell(f, 1, "Disc Value"), "99.5")
+                   Assert.Equal(99.5, Cell(f, 1, "Disc Value").Value)
+                   ' Delete on a disc type clears it and its value.
+                   KeyOn(f, Cell(f, 1, "Disc Type"), Keys.Delete)
+                   Assert.Equal("", Cell(f, 1, "Disc Type").Value)
+                   Assert.Equal(0.0, Cell(f, 1, "Disc Value").Value)
+                   ' Y and N on the two flags.
+                   KeyOn(f, Cell(f, 3, "Applies Online"), Keys.Y)
+                   KeyOn(f, Cell(f, 3, "Active Status"), Keys.N)
+                   Assert.Equal({"Yes", "No"}, {Cell(f, 3, "Applies Online").Value, Cell(f, 3, "Active Status").Value})
+                   ' An EAN code already in another row is refused.
+                   Ui.Seen.Clear()
+                   Type(f, Cell(f, 3, "Ean code"), "8902000001201")
+                   Assert.Equal("Ean code 8902000001201 already available ", Ui.Seen.Single())
+                   Key(f.GrdMatrix, Keys.Escape)
+                   Assert.True(IsDBNull(Cell(f, 3, "Ean code").Value) OrElse Cell(f, 3, "Ean code").Value = "")
+                   ' Copy a rack, paste it on one cell, then on the whole column.
+                   KeyOn(f, Cell(f, 0, "Rack"), Keys.Control Or Keys.C)
+                   KeyOn(f, Cell(f, 3, "Rack"), Keys.Control Or Keys.V)
+                   Assert.Equal("R1", Cell(f, 3, "Rack").Value)
+                   KeyOn(f, Cell(f, 0, "Shelf"), Keys.Control Or Keys.C)
+                   Ui.Answers.Enqueue("Yes")
+                   KeyOn(f, Cell(f, 2, "Shelf"), Keys.Control Or Keys.Shift Or Keys.V)
+                   Assert.Equal({"S1", "S1", "S1", "S1"}, f.GrdMatrix.Rows.Cast(Of UltraGridRow)().Select(Function(r) r.Cells("Shelf").Value))
+                   ' Image path: the file chosen in the dialog, by its name.
+                   Dim img = IO.Path.Combine(IO.Path.GetTempPath(), "tshirt.JPG")
+                   IO.File.WriteAllText(img, "")
+                   OnWindow("Open", Sub(w)
+                                        w.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = img
+                                        w.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+                                    End Sub)
+                   f.GrdMatrix.ActiveCell = Cell(f, 2, "Image Path")
+                   Dim grid = GetType(UltraGrid)
+                   Dim rowsSeen = CType(grid.GetField("mVisibleRows", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f.GrdMatrix), IList)
+                   Dim colsSeen = CType(grid.GetField("mVisibleCols", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f.GrdMatrix), IList)
+                   grid.GetMethod("ViewCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.GrdMatrix, {rowsSeen.IndexOf(f.GrdMatrix.Rows(2)), colsSeen.IndexOf(Cell(f, 2, "Image Path").Column)})
+                   Ui.Pump()
+                   Assert.Equal("tshirt.JPG", Cell(f, 2, "Image Path").Value)
+                   Assert.Equal(1, Cell(f, 2, "Edited").Value)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteMarksARowUnlessTheItemAppliesOnline()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   Ui.Answers.Enqueue("Yes")
+                   KeyOn(f, Cell(f, 2, "Rack"), Keys.Delete)
+                   Assert.Equal("Do you wish to delete this combination ?", Ui.Seen.Last())
+                   Assert.Equal(1, Cell(f, 2, "IsDeleted").Value)
+                   Assert.True(f.GrdMatrix.Rows(2).Hidden)
+                   ' Denim Jeans applies online: no question, nothing marked.
+                   Ui.Answers.Enqueue("Yes")
+                   PickItem(f, "Denim Jeans", "No")
+                   Dim n = Ui.Seen.Count
+                   KeyOn(f, Cell(f, 0, "Rack"), Keys.Delete)
+                   Assert.Equal(n, Ui.Seen.Count)
+                   Assert.Equal(0, Cell(f, 0, "IsDeleted").Value)
                End Sub)
     End Sub
 End Class

@@ -30,6 +30,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         ' the editor laid over the cell being edited
         Private mEditCell As UltraGridCell
+        Private mExitingCell As UltraGridCell
         Private ReadOnly mTextBox As EditTextBox
         Private ReadOnly mCombo As EditComboBox
         Private mEditControl As Control
@@ -476,6 +477,11 @@ Namespace Infragistics.Win.UltraWinGrid
         Friend Function ExitEditMode(cancel As Boolean, force As Boolean) As Boolean
             Dim cell As UltraGridCell = mEditCell
             If cell Is Nothing Then Return True
+            ' Moving away while the cell's own update runs (from BeforeCellUpdate) drops the edit.
+            If cell Is mExitingCell Then
+                CloseEditor()
+                Return True
+            End If
             Dim be As New BeforeExitEditModeEventArgs(force, cancel)
             RaiseEvent BeforeExitEditMode(Me, be)
             If mEditCell IsNot cell Then Return True
@@ -498,7 +504,13 @@ Namespace Infragistics.Win.UltraWinGrid
                     Dim oldValue As Object = cell.Value
                     Dim oldText As String = EditText(cell)
                     If text <> oldText OrElse Not ValueList.SameValue(oldValue, value) AndAlso Not cell.Row.IsFilterRow Then
-                        Dim ok As Boolean = UpdateCellValue(cell, value, False)
+                        mExitingCell = cell
+                        Dim ok As Boolean
+                        Try
+                            ok = UpdateCellValue(cell, value, False)
+                        Finally
+                            mExitingCell = Nothing
+                        End Try
                         If mEditCell IsNot cell Then Return True
                         If Not ok AndAlso Not force Then Return False
                     End If
@@ -539,6 +551,8 @@ Namespace Infragistics.Win.UltraWinGrid
             End If
             If fromCode AndAlso mEditCell Is cell Then CloseEditor()
             Dim newValue As Object = cell.Column.ConvertValue(value)
+            ' Code that sets the value a cell already has changes nothing and raises no events.
+            If fromCode AndAlso Object.Equals(newValue, cell.Value) Then Return True
             Dim e As New BeforeCellUpdateEventArgs(cell, newValue)
             RaiseEvent BeforeCellUpdate(Me, e)
             If e.Cancel Then Return False
@@ -1147,8 +1161,15 @@ Namespace Infragistics.Win.UltraWinGrid
         End Function
 
         Friend Sub HandleKeyPress(e As KeyPressEventArgs)
+            Dim wasEditing As Boolean = mEditCell IsNot Nothing
             OnKeyPress(e)
-            If e.Handled OrElse mEditCell IsNot Nothing Then Return
+            If e.Handled Then Return
+            ' An editor that a KeyPress handler opened takes the key that opened it.
+            If Not wasEditing AndAlso mEditControl Is mTextBox AndAlso mEditCell IsNot Nothing AndAlso Not Char.IsControl(e.KeyChar) Then
+                mTextBox.SelectedText = e.KeyChar
+                e.Handled = True
+            End If
+            If mEditCell IsNot Nothing Then Return
             ' Typing on a cell that is not being edited starts editing with that character.
             If Char.IsControl(e.KeyChar) OrElse mActiveCell Is Nothing Then Return
             If mActiveCell.Column.IsCheckBox Then Return
