@@ -300,4 +300,115 @@ Public Class MatrixExtensionTests
                    Assert.Equal(0, Cell(f, 0, "IsDeleted").Value)
                End Sub)
     End Sub
+    <Fact>
+    Public Sub SaveWritesTheChangesInOneTransaction()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   Con.ExecuteQry("INSERT INTO nt_ver_update (VER) VALUES ('7.1')", True, Nothing, 30)
+                   PickItem(f, "Classic T-Shirt", "No")
+                   Type(f, Cell(f, 0, "Rack"), "R9")
+                   Type(f, Cell(f, 3, "Reorder Max Qty"), "5")
+                   Type(f, Cell(f, 3, "Ean code"), "8903000000011")
+                   Ui.Answers.Enqueue("Yes")
+                   KeyOn(f, Cell(f, 2, "Rack"), Keys.Delete)
+                   Ui.Answers.Enqueue("Yes")
+                   Key(f, Keys.F6)
+                   Assert.Equal({"Do you wish to save matrix combinations?", "Details saved" & Space(25)}, Ui.Seen.Skip(Ui.Seen.Count - 2))
+                   Assert.Equal("R9", Scalar("SELECT MME_RACK FROM med_matrix_extn WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 201 AND MME_CAT3 = 301"))
+                   Assert.Equal(5, CInt(Scalar("SELECT MME_MAX_QTY FROM med_matrix_extn WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 203 AND MME_EANCODE = '8903000000011'")))
+                   Assert.Equal(0, CInt(Scalar("SELECT MME_SELLING_RATE FROM med_matrix_eancode WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 203 AND MME_CAT3 = 303 AND MME_EANCODE = '8903000000011'")))
+                   Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM med_matrix_extn WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 202")))
+                   ' The row with a selling rate stays in Matrix Vs Eancode.
+                   Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM med_matrix_eancode WHERE MME_EANCODE = '8902000001299'")))
+                   Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM MED_NOTIFY_TRANS WHERE MNT_NAME = 'MATRIXEXTN' AND MNT_STATUS = 'P'")))
+                   ' The screen is cleared for the next item.
+                   Assert.Equal(0, f.GrdMatrix.Rows.Count)
+                   ' The sample data as it was, for the other tests.
+                   For Each q In {"DELETE FROM med_matrix_extn WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 203", "DELETE FROM med_matrix_eancode WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 203",
+                                    "UPDATE med_matrix_extn SET MME_RACK = 'R1' WHERE MME_ITEM_CODE = 120", "DELETE FROM nt_ver_update",
+                                    "INSERT INTO med_matrix_extn (MME_ITEM_CODE, MME_CAT1, MME_CAT2, MME_CAT3, MME_RACK, MME_SHELF, MME_BOX, MME_MIN_QTY, MME_MAX_QTY, MME_MIN_DAYS, MME_MAX_DAYS, " &
+                                    "MME_MIN_VALUE, MME_MAX_VALUE, MME_IMAGE_PATH, MME_DISC_TYPE, MME_DISC_VALUE, MME_EANCODE, MME_HSN_CODE, MME_APPLIES_ONLINE, MME_ACTIVE_STATUS) " &
+                                    "VALUES (120, 101, 202, 302, 'R1', 'S2', 'B1', 1, 8, 7, 30, 400, 3000, '', 0, 0, '', '6109', 0, 0)"}
+                       Con.ExecuteQry(q, True, Nothing, 30)
+                   Next
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SaveRefusesMinimumsAboveMaximumsAndDuplicateEanCodes()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   Dim rules = {({"Reorder Min Qty", "Reorder Max Qty"}, "Reorder minimum quantity should not be greater than maximum quantity."),
+                                ({"Reorder Min Days", "Reorder Max Days"}, "Reorder minimum days should not be greater than maximum days."),
+                                ({"Reorder Min Value", "Reorder Max Value"}, "Reorder minimum Value should not be greater than maximum value.")}
+                   For Each rule In rules
+                       Type(f, Cell(f, 3, rule.Item1(0)), "3")
+                       Key(f, Keys.F6)
+                       Assert.Equal(rule.Item2, Ui.Seen.Last())
+                       Assert.Same(Cell(f, 3, rule.Item1(0)), f.GrdMatrix.ActiveCell)
+                       Type(f, Cell(f, 3, rule.Item1(1)), "3")
+                   Next
+                   ' An item's EAN and one with a selling rate in Matrix Vs Eancode: listed, not saved.
+                   Type(f, Cell(f, 3, "Ean code"), "8901000000011")
+                   Type(f, Cell(f, 0, "Ean code"), "8902000001299")
+                   Dim n = Ui.Seen.Count
+                   Key(f, Keys.F6)
+                   Assert.Equal(n, Ui.Seen.Count)
+                   Dim dup = Application.OpenForms.OfType(Of DuplicateEancode)().Single()
+                   Assert.Equal({"8901000000011 101 Item Master", "8902000001299 120 The given eancode is already available in Matrix Vs Eancode."},
+                                dup.UltraGrid1.Rows.Cast(Of UltraGridRow)().Select(Function(r) r.Cells(0).Value & " " & r.Cells(1).Value & " " & r.Cells(2).Value).OrderBy(Function(x) x))
+                   Assert.Equal("8902000001201", Scalar("SELECT MME_EANCODE FROM med_matrix_extn WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 201 AND MME_CAT3 = 301"))
+                   Assert.True(f.btnUpdate.Enabled)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesTheGridRowsToAnExcelFile()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Denim Jeans", "No")
+                   Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "matrix-export.xls")
+                   IO.File.Delete(file)
+                   OnWindow("Save As", Sub(w)
+                                        w.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = file
+                                        w.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
+                                    End Sub)
+                   Key(f, Keys.F10)
+                   Using stream = IO.File.OpenRead(file)
+                       Dim sheet = New NPOI.HSSF.UserModel.HSSFWorkbook(stream).GetSheetAt(0)
+                       Assert.Equal("Code", sheet.GetRow(0).GetCell(0).StringCellValue)
+                       Assert.Equal(3, sheet.LastRowNum)
+                       Assert.Equal("R2", sheet.GetRow(1).GetCell(2).StringCellValue)
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClearAndExitAskFirst()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Denim Jeans", "No")
+                   ' Clear: No keeps the rows, Yes empties the screen.
+                   Ui.Answers.Enqueue("No")
+                   Key(f, Keys.F7)
+                   Assert.Equal(3, f.GrdMatrix.Rows.Count)
+                   Ui.Answers.Enqueue("Yes")
+                   Key(f, Keys.F7)
+                   Assert.Equal({"Do you wish to clear ?", "Do you wish to clear ?"}, Ui.Seen.Skip(Ui.Seen.Count - 2))
+                   Assert.Equal(0, f.GrdMatrix.Rows.Count)
+                   Assert.Equal("", f.GrdHead.Rows(1).Cells(1).Value)
+                   ' Exit after an edit: Cancel stays, No leaves without saving.
+                   PickItem(f, "Denim Jeans", "No")
+                   Type(f, Cell(f, 0, "Box"), "B7")
+                   Ui.Answers.Enqueue("Cancel")
+                   Key(f, Keys.F12)
+                   Assert.StartsWith("Your changes are not updated..", Ui.Seen.Last())
+                   Assert.True(f.Visible)
+                   Ui.Answers.Enqueue("No")
+                   Key(f, Keys.Escape)
+                   Assert.False(f.Visible)
+                   Assert.Equal("B1", Scalar("SELECT MME_BOX FROM med_matrix_extn WHERE MME_ITEM_CODE = 121 AND MME_CAT2 = 202"))
+               End Sub)
+    End Sub
 End Class
