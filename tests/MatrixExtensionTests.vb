@@ -411,4 +411,43 @@ Public Class MatrixExtensionTests
                    Assert.Equal("B1", Scalar("SELECT MME_BOX FROM med_matrix_extn WHERE MME_ITEM_CODE = 121 AND MME_CAT2 = 202"))
                End Sub)
     End Sub
+    ' Main's start guard, with two starts as run.sh makes them: on a copy of mono named TORREVAN, as
+    ' Mono names another process after its runtime. Mono writes a process's stacks on SIGQUIT: the
+    ' second start waits in the guard's message while the first one runs on.
+    <Fact>
+    Public Sub SecondStartSaysTheScreenIsAlreadyOpen()
+        Dim dir = IO.Path.GetDirectoryName(GetType(frmMatrixExtension).Assembly.Location)
+        Dim runtime = IO.Path.Combine(dir, "TORREVAN")
+        If Not IO.File.Exists(runtime) Then Diagnostics.Process.Start("cp", "/proc/" & Diagnostics.Process.GetCurrentProcess().Id & "/exe " & runtime).WaitForExit()
+        Dim start = Function()
+                        Dim si As New Diagnostics.ProcessStartInfo(runtime, "TORREVAN.exe TESTDB -1 1 PRO RPOS7 1 1 1 1 0 0") With {.WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True}
+                        si.EnvironmentVariables("MONO_IOMAP") = "all"
+                        Return Diagnostics.Process.Start(si)
+                    End Function
+        Dim first = start()
+        Threading.Thread.Sleep(3000)
+        Dim second = start()
+        Dim dump As New Text.StringBuilder
+        AddHandler second.OutputDataReceived, Sub(s, e)
+                                                  SyncLock dump
+                                                      dump.AppendLine(e.Data)
+                                                  End SyncLock
+                                              End Sub
+        second.BeginOutputReadLine()
+        Try
+            For i = 1 To 20
+                Threading.Thread.Sleep(1500)
+                Diagnostics.Process.Start("kill", "-QUIT " & second.Id).WaitForExit()
+                Threading.Thread.Sleep(500)
+                SyncLock dump
+                    If dump.ToString().Contains("CheckForExistingInstance") Then Exit For
+                End SyncLock
+            Next
+            Assert.Matches("Interaction\.MsgBox[^\n]*\n[^\n]*modcommon\.CheckForExistingInstance", dump.ToString())
+            Assert.False(first.HasExited)
+        Finally
+            first.Kill()
+            second.Kill()
+        End Try
+    End Sub
 End Class
