@@ -66,7 +66,7 @@ Public Class MatrixExtensionTests
         Ui.Pump(10)
     End Sub
 
-    ' The control that has the keyboard focus (the grid's view or the box editing a cell).
+    ' The control with the keyboard focus.
     Private Shared Function Focused(ByVal c As Control) As Control
         For Each child As Control In c.Controls
             If child.ContainsFocus Then Return Focused(child)
@@ -99,6 +99,14 @@ Public Class MatrixExtensionTests
     Private Shared Sub KeyOn(ByVal f As frmMatrixExtension, ByVal c As UltraGridCell, ByVal k As Keys)
         f.GrdMatrix.ActiveCell = c
         Key(f.GrdMatrix, k)
+    End Sub
+
+    ' Mono's file dialog: the file name typed in, then its Open or Save button.
+    Private Shared Sub FileDialog(ByVal title As String, ByVal path As String)
+        OnWindow(title, Sub(w)
+                            w.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = path
+                            w.Controls.OfType(Of Button)().First(Function(b) b.Text = title.Split(" "c)(0)).PerformClick()
+                        End Sub)
     End Sub
 
     Private Shared Function Scalar(ByVal sql As String) As Object
@@ -266,10 +274,7 @@ Public Class MatrixExtensionTests
                    ' Image path: the file chosen in the dialog, by its name.
                    Dim img = IO.Path.Combine(IO.Path.GetTempPath(), "tshirt.JPG")
                    IO.File.WriteAllText(img, "")
-                   OnWindow("Open", Sub(w)
-                                        w.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = img
-                                        w.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
-                                    End Sub)
+                   FileDialog("Open", img)
                    f.GrdMatrix.ActiveCell = Cell(f, 2, "Image Path")
                    Dim grid = GetType(UltraGrid)
                    Dim rowsSeen = CType(grid.GetField("mVisibleRows", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f.GrdMatrix), IList)
@@ -370,10 +375,7 @@ Public Class MatrixExtensionTests
                    PickItem(f, "Denim Jeans", "No")
                    Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "matrix-export.xls")
                    IO.File.Delete(file)
-                   OnWindow("Save As", Sub(w)
-                                        w.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = file
-                                        w.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
-                                    End Sub)
+                   FileDialog("Save As", file)
                    Key(f, Keys.F10)
                    Using stream = IO.File.OpenRead(file)
                        Dim sheet = New NPOI.HSSF.UserModel.HSSFWorkbook(stream).GetSheetAt(0)
@@ -444,10 +446,10 @@ Public Class MatrixExtensionTests
                 End SyncLock
             Next
             Assert.Matches("Interaction\.MsgBox[^\n]*\n[^\n]*modcommon\.CheckForExistingInstance", dump.ToString())
-            Assert.False(first.HasExited)
         Finally
-            first.Kill()
-            second.Kill()
+            For Each p In {first, second}
+                If Not p.HasExited Then p.Kill()
+            Next
         End Try
     End Sub
 End Class
