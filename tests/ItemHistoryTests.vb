@@ -217,7 +217,7 @@ Public Class ItemHistoryTests
                                ' Brand: Acme and Nova marked with Space.
                                OnLov(Sub(l)
                                          Dim box = l.Controls("TxtFilter")
-                                         Press(box, Keys.Down) : Press(box, Keys.Space)
+                                         Press(box, Keys.Space)
                                          Press(box, Keys.Down) : Press(box, Keys.Down) : Press(box, Keys.Space)
                                          Press(box, Keys.Enter)
                                      End Sub)
@@ -467,7 +467,7 @@ Public Class ItemHistoryTests
                    Dim parent As New Form : parent.Show()
                    OnLov(Sub(l)
                              Dim box = l.Controls("TxtFilter")
-                             Press(box, Keys.Down) : Press(box, Keys.Space)
+                             Press(box, Keys.Space)
                              Press(box, Keys.Down) : Press(box, Keys.Space)
                              Press(box, Keys.Down) : Press(box, Keys.Space) : Press(box, Keys.Space)
                              Press(box, Keys.Enter)

@@ -30,6 +30,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         ' the editor laid over the cell being edited
         Private mEditCell As UltraGridCell
+        Private mExitingCell As UltraGridCell
         Private ReadOnly mTextBox As EditTextBox
         Private ReadOnly mCombo As EditComboBox
         Private mEditControl As Control
@@ -169,6 +170,8 @@ Namespace Infragistics.Win.UltraWinGrid
             bnd.Columns.List.Clear()
             bnd.SortedColumns.Clear()
             mRows = New RowsCollection(Me)
+            ' The view shows no rows of the old source until the posted sync builds the new ones.
+            mVisibleRows = New List(Of UltraGridRow)
             If mTable IsNot Nothing Then
                 For Each dc As DataColumn In mTable.Columns
                     Dim c As New UltraGridColumn(bnd, dc.ColumnName, dc.DataType, dc)
@@ -183,6 +186,8 @@ Namespace Infragistics.Win.UltraWinGrid
             mNeedCols = True
             mNeedRows = True
             If mTable IsNot Nothing Then RaiseEvent InitializeLayout(Me, New InitializeLayoutEventArgs(mLayout))
+            ' The grid follows the binding's current record, the first one after binding.
+            If mTable IsNot Nothing Then ChangeActiveRow(mRows.List.FirstOrDefault())
             RequestSync(True)
         End Sub
 
@@ -501,6 +506,11 @@ Namespace Infragistics.Win.UltraWinGrid
         Friend Function ExitEditMode(cancel As Boolean, force As Boolean) As Boolean
             Dim cell As UltraGridCell = mEditCell
             If cell Is Nothing Then Return True
+            ' Moving away while the cell's own update runs (from BeforeCellUpdate) drops the edit.
+            If cell Is mExitingCell Then
+                CloseEditor()
+                Return True
+            End If
             Dim be As New BeforeExitEditModeEventArgs(force, cancel)
             RaiseEvent BeforeExitEditMode(Me, be)
             If mEditCell IsNot cell Then Return True
@@ -523,7 +533,13 @@ Namespace Infragistics.Win.UltraWinGrid
                     Dim oldValue As Object = cell.Value
                     Dim oldText As String = EditText(cell)
                     If text <> oldText OrElse Not ValueList.SameValue(oldValue, value) AndAlso Not cell.Row.IsFilterRow Then
-                        Dim ok As Boolean = UpdateCellValue(cell, value, False)
+                        mExitingCell = cell
+                        Dim ok As Boolean
+                        Try
+                            ok = UpdateCellValue(cell, value, False)
+                        Finally
+                            mExitingCell = Nothing
+                        End Try
                         If mEditCell IsNot cell Then Return True
                         If Not ok AndAlso Not force Then Return False
                     End If
@@ -564,6 +580,8 @@ Namespace Infragistics.Win.UltraWinGrid
             End If
             If fromCode AndAlso mEditCell Is cell Then CloseEditor()
             Dim newValue As Object = cell.Column.ConvertValue(value)
+            ' Code that sets the value a cell already has changes nothing and raises no events.
+            If fromCode AndAlso Object.Equals(newValue, cell.Value) Then Return True
             Dim e As New BeforeCellUpdateEventArgs(cell, newValue)
             RaiseEvent BeforeCellUpdate(Me, e)
             If e.Cancel Then Return False
@@ -1187,12 +1205,13 @@ Namespace Infragistics.Win.UltraWinGrid
         Friend Sub HandleKeyPress(e As KeyPressEventArgs)
             Dim wasEditing As Boolean = mEditCell IsNot Nothing
             OnKeyPress(e)
-            ' A KeyPress handler that entered edit mode and left the key unhandled: the key goes to the editor.
-            If Not e.Handled AndAlso Not wasEditing AndAlso mEditControl Is mTextBox AndAlso Not Char.IsControl(e.KeyChar) Then
+            If e.Handled Then Return
+            ' An editor that a KeyPress handler opened takes the key that opened it.
+            If Not wasEditing AndAlso mEditControl Is mTextBox AndAlso mEditCell IsNot Nothing AndAlso Not Char.IsControl(e.KeyChar) Then
                 mTextBox.SelectedText = e.KeyChar
                 e.Handled = True
             End If
-            If e.Handled OrElse mEditCell IsNot Nothing Then Return
+            If mEditCell IsNot Nothing Then Return
             ' Typing on a cell that is not being edited starts editing with that character.
             If Char.IsControl(e.KeyChar) OrElse mActiveCell Is Nothing Then Return
             If mActiveCell.Column.IsCheckBox Then Return
@@ -1360,8 +1379,6 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
             mGrid.HandleKeyPress(e)
-            ' A character left unhandled after the handler began editing goes on to the editor.
-            If Not e.Handled AndAlso Not Char.IsControl(e.KeyChar) AndAlso mGrid.EditBox IsNot Nothing Then mGrid.EditBox.SelectedText = e.KeyChar
             e.Handled = True
         End Sub
 
