@@ -35,6 +35,9 @@ case "$1" in
   test)
     dotnet build "$ROOT/tests/TORREVAN.Tests.vbproj" -nologo -v q
     start_sqlserver
+    # The tests run in a home of their own, where Mono keeps its registry and the file dialog's last folder.
+    RUNNER=$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
+    export HOME=$(mktemp -d)
     write_registry
     export SQLSTUB_PORT=$PORT
     if [ -z "$DISPLAY" ]; then
@@ -43,8 +46,7 @@ case "$1" in
     fi
     rm -f "$ROOT/tests/results.xml" "$DATA"/TESTDB.*
     set +e
-    mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
-      "$ROOT/tests/bin/Debug/net48/TORREVAN.Tests.dll" -noappdomain -parallel none -xml "$ROOT/tests/results.xml"
+    timeout 2400 mono "$RUNNER" "$ROOT/tests/bin/Debug/net48/TORREVAN.Tests.dll" -noappdomain -parallel none -xml "$ROOT/tests/results.xml"
     rc=$?
     set -e
     [ -f "$ROOT/tests/results.xml" ] || exit 1

@@ -16,6 +16,11 @@ Public Class BulkUpdateTests
 
     ' The control that has the keyboard focus (the grid's view or the box editing a cell).
     Private Shared Function Focused(ByVal c As Control) As Control
+        ' After a message box the window manager gives the focus back a little later.
+        For i = 1 To 50
+            If c.ContainsFocus Then Exit For
+            Ui.Pump(1)
+        Next
         For Each child As Control In c.Controls
             If child.ContainsFocus Then Return Focused(child)
         Next

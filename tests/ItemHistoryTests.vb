@@ -365,13 +365,7 @@ Public Class ItemHistoryTests
                    Enter(f, 4, "UW0001")
                    Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "item-history-test.xls")
                    IO.File.Delete(file)
-                   OnShown(Function(x) x.Controls.OfType(Of Control).Any(Function(c) TypeOf c Is ComboBox) AndAlso Not x.Controls.ContainsKey("GrdMain"),
-                           Sub(d)
-                               For Each c In d.Controls.OfType(Of ComboBox)().Where(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
-                                   c.Text = file
-                               Next
-                               d.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
-                           End Sub)
+                   Ui.AnswerFileDialog("Save As", file)
                    f.btnExport.PerformClick() : Ui.Pump()
                    Failed()
                    Using s = IO.File.OpenRead(file)

@@ -101,14 +101,6 @@ Public Class MatrixExtensionTests
         Key(f.GrdMatrix, k)
     End Sub
 
-    ' Mono's file dialog: the file name typed in, then its Open or Save button.
-    Private Shared Sub FileDialog(ByVal title As String, ByVal path As String)
-        OnWindow(title, Sub(w)
-                            w.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = path
-                            w.Controls.OfType(Of Button)().First(Function(b) b.Text = title.Split(" "c)(0)).PerformClick()
-                        End Sub)
-    End Sub
-
     Private Shared Function Scalar(ByVal sql As String) As Object
         Return Con.GetValueFromTbl(sql, True, Nothing, 30)
     End Function
@@ -274,7 +266,7 @@ Public Class MatrixExtensionTests
                    ' Image path: the file chosen in the dialog, by its name.
                    Dim img = IO.Path.Combine(IO.Path.GetTempPath(), "tshirt.JPG")
                    IO.File.WriteAllText(img, "")
-                   FileDialog("Open", img)
+                   Ui.AnswerFileDialog("Open", img)
                    f.GrdMatrix.ActiveCell = Cell(f, 2, "Image Path")
                    Dim grid = GetType(UltraGrid)
                    Dim rowsSeen = CType(grid.GetField("mVisibleRows", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f.GrdMatrix), IList)
@@ -375,7 +367,7 @@ Public Class MatrixExtensionTests
                    PickItem(f, "Denim Jeans", "No")
                    Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "matrix-export.xls")
                    IO.File.Delete(file)
-                   FileDialog("Save As", file)
+                   Ui.AnswerFileDialog("Save As", file)
                    Key(f, Keys.F10)
                    Using stream = IO.File.OpenRead(file)
                        Dim sheet = New NPOI.HSSF.UserModel.HSSFWorkbook(stream).GetSheetAt(0)

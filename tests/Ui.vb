@@ -3,12 +3,14 @@
 Public Module Ui
     Private ReadOnly Work As New Concurrent.BlockingCollection(Of Action)
     Private UiThread As Threading.Thread
+    Private Stuck As Boolean
     Private WithEvents Answerer As Timer
     Public ReadOnly Answers As New Queue(Of String)
     Public ReadOnly Seen As New List(Of String)
 
     ' Runs body on the UI thread and rethrows what it threw.
     Public Sub Run(ByVal body As Action)
+        If Stuck Then Throw New TimeoutException("UI thread stuck in an earlier test")
         SyncLock Work
             If UiThread Is Nothing Then
                 UiThread = New Threading.Thread(Sub()
@@ -37,7 +39,10 @@ Public Module Ui
                          done.Set()
                      End Try
                  End Sub)
-        If Not done.Wait(TimeSpan.FromMinutes(3)) Then Throw New TimeoutException("UI thread did not finish")
+        If Not done.Wait(TimeSpan.FromMinutes(3)) Then
+            Stuck = True
+            Throw New TimeoutException("UI thread did not finish")
+        End If
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
 
@@ -47,6 +52,27 @@ Public Module Ui
             Application.DoEvents()
             Threading.Thread.Sleep(20)
         Next
+    End Sub
+
+    ' Answers Mono's file dialog titled title ("Open", "Save As") with path: types the file name and
+    ' presses Open or Save, again on each tick until the dialog closes, as its first ticks may come
+    ' before it is ready.
+    Public Sub AnswerFileDialog(ByVal title As String, ByVal path As String)
+        Dim seen As Boolean = False
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               Dim w = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.Text = title)
+                               If w Is Nothing Then
+                                   If seen Then t.Dispose()
+                                   Return
+                               End If
+                               seen = True
+                               For Each c In w.Controls.OfType(Of ComboBox)().Where(Function(x) x.GetType() Is GetType(ComboBox) AndAlso x.DropDownStyle = ComboBoxStyle.DropDown)
+                                   c.Text = path
+                               Next
+                               w.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = title.Split(" "c)(0)).PerformClick()
+                           End Sub
+        t.Start()
     End Sub
 
     ' Answers an open message box with the next queued button text (OK when none is queued).
