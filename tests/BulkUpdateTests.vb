@@ -24,6 +24,8 @@ Public Class BulkUpdateTests
         For Each child As Control In c.Controls
             If child.ContainsFocus Then Return Focused(child)
         Next
+        ' Still without it: the control that the form last made active.
+        If TypeOf c Is Form AndAlso CType(c, Form).ActiveControl IsNot Nothing Then Return CType(c, Form).ActiveControl
         Return c
     End Function
 
