@@ -36,7 +36,7 @@ case "$1" in
     dotnet build "$ROOT/tests/TORREVAN.Tests.vbproj" -nologo -v q
     start_sqlserver
     # The tests run in a home of their own, where Mono keeps its registry and the file dialog's last folder.
-    RUNNER=$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
+    RUNNER=${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
     export HOME=$(mktemp -d)
     write_registry
     export SQLSTUB_PORT=$PORT
