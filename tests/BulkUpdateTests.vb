@@ -29,10 +29,6 @@ Public Class BulkUpdateTests
         Return c
     End Function
 
-    Private Shared Sub Raise(ByVal target As Control, ByVal name As String, ByVal e As EventArgs)
-        GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
-    End Sub
-
     ' A key stroke on the focused control of the screen, as the message loop delivers it.
     Private Shared Sub Key(ByVal f As Form, ByVal keyData As Keys)
         Ui.Pump()
@@ -53,18 +49,6 @@ Public Class BulkUpdateTests
         Next
     End Sub
 
-    ' Runs act on the window titled title once it is open, as a user answers a modal window.
-    Private Shared Sub OnWindow(ByVal title As String, ByVal act As Action(Of Form))
-        Dim t As New Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               Dim w = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Text = title AndAlso x.Visible)
-                               If w Is Nothing Then Return
-                               t.Stop()
-                               act(w)
-                           End Sub
-        t.Start()
-    End Sub
-
     Private Shared Function Row(ByVal g As UltraGrid, ByVal code As Integer) As UltraGridRow
         For Each r As UltraGridRow In g.Rows
             If CInt(r.Cells("Code").Value) = code Then Return r
@@ -79,10 +63,6 @@ Public Class BulkUpdateTests
         Type(f, text)
         Key(f, Keys.Enter)
     End Sub
-
-    Private Shared Function Scalar(ByVal sql As String) As Object
-        Return Con.GetValueFromTbl(sql, True, Nothing, 30)
-    End Function
 
     Private Shared Function Changed(ByVal c As UltraGridCell) As Boolean
         Return c.Appearance.ForeColor = Color.Blue AndAlso c.Appearance.FontData.Bold = DefaultableBoolean.True AndAlso c.Row.Appearance.BackColor = Color.LavenderBlush

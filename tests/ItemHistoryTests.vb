@@ -35,8 +35,8 @@ Public Class ItemHistoryTests
         Dim t As Control = Target(c)
         Dim e As New KeyEventArgs(key)
         Dim f As Form = t.FindForm()
-        If f IsNot Nothing AndAlso f IsNot t AndAlso f.KeyPreview Then GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(f, {e})
-        If Not e.Handled AndAlso Not t.IsDisposed Then GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(t, {e})
+        If f IsNot Nothing AndAlso f IsNot t AndAlso f.KeyPreview Then Raise(f, "OnKeyDown", e)
+        If Not e.Handled AndAlso Not t.IsDisposed Then Raise(t, "OnKeyDown", e)
         ' What the list box itself does with an arrow key.
         If Not e.Handled AndAlso TypeOf t Is ListBox AndAlso (key = Keys.Down OrElse key = Keys.Up) Then
             Dim l = CType(t, ListBox)
@@ -50,7 +50,7 @@ Public Class ItemHistoryTests
         For Each ch As Char In text
             Dim t As Control = Target(c)
             Dim e As New KeyPressEventArgs(ch)
-            GetType(Control).GetMethod("OnKeyPress", Flags).Invoke(t, {e})
+            Raise(t, "OnKeyPress", e)
             If Not e.Handled AndAlso TypeOf t Is TextBoxBase Then CType(t, TextBoxBase).SelectedText = ch
         Next
         Ui.Pump(2)

@@ -12,10 +12,6 @@ Public Class MatrixExtensionTests
         Return f
     End Function
 
-    Private Shared Sub Raise(ByVal target As Control, ByVal name As String, ByVal e As EventArgs)
-        GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
-    End Sub
-
     ' A key on a grid, as its view receives it; a key on the screen, as its KeyPreview sees it first.
     ' In a modal window no pumping follows: that would take the message that ends the window's loop.
     Private Shared Sub Key(ByVal g As UltraGrid, ByVal k As Keys, Optional ByVal pump As Boolean = True)
@@ -26,18 +22,6 @@ Public Class MatrixExtensionTests
     Private Shared Sub Key(ByVal f As Form, ByVal k As Keys)
         Raise(f, "OnKeyDown", New KeyEventArgs(k))
         Ui.Pump()
-    End Sub
-
-    ' Runs act on the window titled title once it is open, as a user works in a modal window.
-    Private Shared Sub OnWindow(ByVal title As String, ByVal act As Action(Of Form))
-        Dim t As New Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               Dim w = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Text = title AndAlso x.Visible)
-                               If w Is Nothing Then Return
-                               t.Stop()
-                               act(w)
-                           End Sub
-        t.Start()
     End Sub
 
     Private Shared Function GridOf(ByVal w As Control) As UltraGrid
@@ -100,10 +84,6 @@ Public Class MatrixExtensionTests
         f.GrdMatrix.ActiveCell = c
         Key(f.GrdMatrix, k)
     End Sub
-
-    Private Shared Function Scalar(ByVal sql As String) As Object
-        Return Con.GetValueFromTbl(sql, True, Nothing, 30)
-    End Function
 
     Private Shared Function Names(ByVal f As frmMatrixExtension) As List(Of String)
         Return f.GrdMatrix.Rows.Cast(Of UltraGridRow)().Select(Function(r) CStr(r.Cells("Name").Value).Replace(vbCrLf, "|").Replace(vbLf, "|")).ToList()

@@ -54,6 +54,27 @@ Public Module Ui
         Next
     End Sub
 
+    ' Raises a control's event as the message loop does (OnKeyDown, OnKeyPress, ...).
+    Public Sub Raise(ByVal target As Control, ByVal name As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
+    End Sub
+
+    ' Runs act on the window titled title once it is open, as a user works in a modal window.
+    Public Sub OnWindow(ByVal title As String, ByVal act As Action(Of Form))
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               Dim w = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Text = title AndAlso x.Visible)
+                               If w Is Nothing Then Return
+                               t.Stop()
+                               act(w)
+                           End Sub
+        t.Start()
+    End Sub
+
+    Public Function Scalar(ByVal sql As String) As Object
+        Return Con.GetValueFromTbl(sql, True, Nothing, 30)
+    End Function
+
     ' Answers Mono's file dialog titled title ("Open", "Save As") with path: types the file name and
     ' presses Open or Save, again on each tick until the dialog closes, as its first ticks may come
     ' before it is ready.
