@@ -23,7 +23,7 @@ Public Class ClsCategoryBuilder
     Private diviid As String
     Private locid As String
     Private DeptID As Int16
-    Private ItemCode As Int16
+    Private ItemCode As Integer
     Private Mode As String
     Private ShowCatForSelectedItem As Boolean
     Private CatPrefix As String
@@ -43,7 +43,7 @@ Public Class ClsCategoryBuilder
     Private WithEvents UDSHdr As UltraDataSource
 #End Region
 
-    Public Sub New(ByVal companyid As String, ByVal DivisionID As String, ByVal LocationID As String, ByVal DepartId As Int16, ByVal Icode As Int16, ByVal ModetoSet As String, ByVal PrefixOfCat As String, ByVal CanMultiselect As Boolean)
+    Public Sub New(ByVal companyid As String, ByVal DivisionID As String, ByVal LocationID As String, ByVal DepartId As Int16, ByVal Icode As Integer, ByVal ModetoSet As String, ByVal PrefixOfCat As String, ByVal CanMultiselect As Boolean)
         compid = companyid
         diviid = DivisionID
         locid = LocationID

@@ -204,33 +204,47 @@ Public Class ItemHistoryTests
                End Sub)
     End Sub
 
+    ' Without an item every category is listed; with one (its code above 32767 here) those of the item.
     <Fact>
     Public Sub CategoryListTakesSeveralValuesOfACategory()
         Ui.Run(Sub()
                    Dim f = Open()
-                   f.GrdHdr.ActiveRow = f.GrdHdr.Rows(5)
                    Dim listed As New List(Of String)
-                   OnShown(Function(x) x.Controls.ContainsKey("pan1"),
-                           Sub(cat)
-                               Dim grd = CType(cat.Controls.Find("GrdVw", True)(0), UltraGrid)
-                               listed.AddRange(grd.Rows.Cast(Of UltraGridRow).Select(Function(r) r.Cells(0).Text))
-                               ' Brand: Acme and Nova marked with Space.
-                               OnLov(Sub(l)
-                                         Dim box = l.Controls("TxtFilter")
-                                         Press(box, Keys.Space)
-                                         Press(box, Keys.Down) : Press(box, Keys.Down) : Press(box, Keys.Space)
-                                         Press(box, Keys.Enter)
-                                     End Sub)
-                               Press(grd, Keys.Enter)
-                               CType(cat.Controls.Find("btnOk", True)(0), UltraButton).PerformClick()
-                           End Sub)
-                   Press(f.GrdHdr, Keys.Enter)
-                   Failed()
+                   Dim chooseBrands = Sub()
+                                          f.GrdHdr.ActiveRow = f.GrdHdr.Rows(5)
+                                          listed.Clear()
+                                          OnShown(Function(x) x.Controls.ContainsKey("pan1"),
+                                                  Sub(cat)
+                                                      Dim grd = CType(cat.Controls.Find("GrdVw", True)(0), UltraGrid)
+                                                      listed.AddRange(grd.Rows.Cast(Of UltraGridRow).Select(Function(r) r.Cells(0).Text))
+                                                      ' Brand: the first and the third value (the last) marked with Space.
+                                                      OnLov(Sub(l)
+                                                                Dim box = l.Controls("TxtFilter")
+                                                                Press(box, Keys.Space)
+                                                                Press(box, Keys.Down) : Press(box, Keys.Down) : Press(box, Keys.Space)
+                                                                Press(box, Keys.Enter)
+                                                            End Sub)
+                                                      Press(grd, Keys.Enter)
+                                                      CType(cat.Controls.Find("btnOk", True)(0), UltraButton).PerformClick()
+                                                  End Sub)
+                                          Press(f.GrdHdr, Keys.Enter)
+                                          Failed()
+                                      End Sub
+                   chooseBrands()
                    Assert.Equal({"Brand", "Colour", "Size"}, listed)
                    Assert.Equal("<Multi Selection>", Hdr(f, 5))
                    Assert.Equal("(mih_category_1 in (101,103))", Bus(f).PropCatCode)
                    f.btnLoad.PerformClick() : Ui.Pump()
                    Assert.Equal("101,103,104,106,120", String.Join(",", Codes(f).Split(","c).OrderBy(Function(x) x)))
+                   Con.ExecuteQry("insert into med_category_dtl_matrix (MCDM_ITEM_CODE, MCDM_CAT_ANAME, MCDM_CAT_CODE) values (500101, 'MIH_CATEGORY_1', 102), (500101, 'MIH_CATEGORY_1', 103)")
+                   Try
+                       Enter(f, 4, "GIFTWRAP")
+                       chooseBrands()
+                       Assert.Equal({"Brand"}, listed)
+                       Assert.Equal("(mih_category_1 in (102,103))", Bus(f).PropCatCode)
+                   Finally
+                       Con.ExecuteQry("delete from med_category_dtl_matrix where MCDM_ITEM_CODE = 500101")
+                   End Try
                End Sub)
     End Sub
 
