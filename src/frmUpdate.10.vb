@@ -365,11 +365,10 @@ Partial Public Class frmUpdate
     End Sub
 
     ''' <summary>
-    ''' The parameter value of a cell for the Save, by the rules of FormatQryValue: DBNull is NULL,
-    ''' an empty Int or Money is 0, Text is a string and Date a date. Other values pass unchanged.
+    ''' The parameter value of a cell for the Save, by the rules of FormatQryValue: an empty Int or
+    ''' Money is 0, Text is a string (an empty one '') and Date a date. Other values pass unchanged.
     ''' </summary>
     Private Function QryParamValue(ByVal col As String, ByVal Val As Object) As Object
-        If Val Is Nothing OrElse IsDBNull(Val) Then Return DBNull.Value
         Dim strDtype As String = hshDtype(col).ToString().ToUpper
         If strDtype = "INT" Or strDtype = "MONEY" Then
             If Val.ToString = "" Then Return 0

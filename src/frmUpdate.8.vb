@@ -14,8 +14,8 @@ Partial Public Class frmUpdate
 
             If grdData.ActiveCell Is Nothing Then Exit Sub
             If e.KeyCode = Keys.Enter Then
-                ' Entry 0 of cmbenter moves Enter to the next row. Entry 1 moves it to the cell
-                ' below.
+                ' Entry 0 of cmbenter moves Enter to the next row. Entry 1 moves it to the next
+                ' cell.
                 If Me.cmbenter.SelectedIndex = 0 Then
                     Dim lastrow As Integer
                     ' "Show all" on the button means only modified rows are visible. The last
@@ -65,7 +65,7 @@ Partial Public Class frmUpdate
 
                     End If
                 ElseIf Me.cmbenter.SelectedIndex = 1 Then
-                    grdData.PerformAction(UltraGridAction.BelowCell)
+                    grdData.PerformAction(UltraGridAction.NextCell)
                     Exit Sub
                 End If
             End If

@@ -271,18 +271,19 @@ Public Class BulkUpdateTests
     End Sub
 
     <Fact>
-    Public Sub EnterMovesDownF2EditsAndFindGoesToTheField()
+    Public Sub EnterMovesDownOrRightF2EditsAndFindGoesToTheField()
         Ui.Run(Sub()
                    Dim f = Open(1)
                    Dim g = f.grdData
                    Assert.Equal({"Below Cell", "Next Cell"}, f.cmbenter.Items.Cast(Of Object)().Select(Function(i) i.DisplayText.ToString()).ToArray())
-                   g.ActiveCell = Row(g, 102).Cells("Remarks")
+                   g.ActiveCell = Row(g, 102).Cells("HSN Code")
+                   Key(f, Keys.Enter)
+                   Assert.Equal(103, CInt(g.ActiveCell.Row.Cells("Code").Value))
+                   Assert.Equal("HSN Code", g.ActiveCell.Column.Key)
+                   f.cmbenter.SelectedIndex = 1
                    Key(f, Keys.Enter)
                    Assert.Equal(103, CInt(g.ActiveCell.Row.Cells("Code").Value))
                    Assert.Equal("Remarks", g.ActiveCell.Column.Key)
-                   f.cmbenter.SelectedIndex = 1
-                   Key(f, Keys.Enter)
-                   Assert.Equal(104, CInt(g.ActiveCell.Row.Cells("Code").Value))
                    Key(f, Keys.F2)
                    Assert.True(g.ActiveCell.IsInEditMode)
                    Assert.Equal(g.ActiveCell.Text.Length, g.ActiveCell.SelStart)
@@ -316,6 +317,24 @@ Public Class BulkUpdateTests
                End Sub)
     End Sub
 
+    ' An emptied cell is saved by the rules of FormatQryValue: a number as 0, a text as ''.
+    <Fact>
+    Public Sub SaveWritesAnEmptiedNumberAsZeroAndAnEmptiedTextAsEmpty()
+        Ui.Run(Sub()
+                   Dim f = Open(1)
+                   For Each c In {"Min Qty", "Remarks"}
+                       f.grdData.ActiveCell = Row(f.grdData, 106).Cells(c)
+                       Key(f, Keys.F2)
+                       CType(Focused(f), TextBoxBase).Clear()
+                       Key(f, Keys.Enter)
+                   Next
+                   f.btnUpdate.PerformClick()
+                   Assert.Contains(Ui.Seen, Function(m) m.StartsWith("Details saved"))
+                   Assert.Equal(0, CInt(Scalar("select MIH_ITEM_MIN_QTY from med_item_hdr where MIH_ITEM_CODE = 106")))
+                   Assert.Equal("", Scalar("select MIH_REMARKS from med_item_hdr where MIH_ITEM_CODE = 106"))
+               End Sub)
+    End Sub
+
     <Fact>
     Public Sub SaveOfCustomersGoesThroughTheAccountsComponentAndAFailureRollsBack()
         Ui.Run(Sub()
@@ -326,17 +345,21 @@ Public Class BulkUpdateTests
                    Assert.Equal(3, CInt(AccountsDLL.Committed(0)(3)))
                    Assert.Equal("City Clinic", AccountsDLL.Committed(0)(4))
                    f.Dispose()
-                   ' Item 104's new name is written, then item 105's emptied quantity fails: nothing stays.
-                   f = Open(1)
-                   Enter(f, Row(f.grdData, 104).Cells("Name"), "Bottle 1L")
-                   f.grdData.ActiveCell = Row(f.grdData, 105).Cells("Max Qty")
-                   Key(f, Keys.F2)
-                   CType(Focused(f), TextBoxBase).Clear()
-                   Key(f, Keys.Enter)
-                   f.btnUpdate.PerformClick()
-                   Assert.Contains(Ui.Seen, Function(m) m.StartsWith("Save failed"))
-                   Assert.Equal("Steel Water Bottle", Scalar("select MIH_ITEM_NAME from med_item_hdr where MIH_ITEM_CODE = 104"))
-                   Assert.True(Changed(Row(f.grdData, 104).Cells("Name")))
+                   ' Customer 3's new credit days are written, then the accounts component refuses
+                   ' customer 4, who has no name: nothing stays, in the table or the component.
+                   Con.ExecuteQry("update MED_CUSTOMER_MAST set MCM_CUST_NAME = '' where MCM_CUST_CODE = 4", True, Nothing, 30)
+                   Try
+                       f = Open(3)
+                       Enter(f, Row(f.grdData, 3).Cells("Credit Days"), "25")
+                       Enter(f, Row(f.grdData, 4).Cells("Credit Days"), "25")
+                       f.btnUpdate.PerformClick()
+                       Assert.Contains("Save failed" & vbNewLine & "Ledger code and name are required", Ui.Seen)
+                       Assert.Equal({20, 7}, {CInt(Scalar("select MCM_CREDIT_DAYS from MED_CUSTOMER_MAST where MCM_CUST_CODE = 3")), CInt(Scalar("select MCM_CREDIT_DAYS from MED_CUSTOMER_MAST where MCM_CUST_CODE = 4"))})
+                       Assert.Empty(AccountsDLL.Committed)
+                       Assert.True(Changed(Row(f.grdData, 3).Cells("Credit Days")))
+                   Finally
+                       Con.ExecuteQry("update MED_CUSTOMER_MAST set MCM_CUST_NAME = 'Ravi Stores' where MCM_CUST_CODE = 4", True, Nothing, 30)
+                   End Try
                End Sub)
     End Sub
 
