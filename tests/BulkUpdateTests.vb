@@ -68,21 +68,6 @@ Public Class BulkUpdateTests
         Return c.Appearance.ForeColor = Color.Blue AndAlso c.Appearance.FontData.Bold = DefaultableBoolean.True AndAlso c.Row.Appearance.BackColor = Color.LavenderBlush
     End Function
 
-    ' main's two start guards, each by the query main asks: employees open only without
-    ' centralized security, another master only when it allows the bulk update.
-    <Fact>
-    Public Sub StartGuardsFollowSecurityAndMasterSetting()
-        Ui.Run(Sub()
-                   StartTests.StartAs(109)
-                   Assert.Equal(0, CInt(Scalar("select SECURITY_CONTROL from RSM_CONFIG")))
-                   Con.ExecuteQry("update RSM_CONFIG set SECURITY_CONTROL = 1", True, Nothing, 30)
-                   Assert.NotEqual(0, CInt(Scalar("select SECURITY_CONTROL from RSM_CONFIG")))
-                   Con.ExecuteQry("update RSM_CONFIG set SECURITY_CONTROL = 0", True, Nothing, 30)
-                   Assert.Equal(1, CInt(Scalar("SELECT MST_ALLOW_BULKUPDATE  FROM CUSTOM_MASTER   WHERE MST_PK = 1")))
-                   Assert.NotEqual(1, CInt(Scalar("SELECT MST_ALLOW_BULKUPDATE  FROM CUSTOM_MASTER   WHERE MST_PK = 5")))
-               End Sub)
-    End Sub
-
     <Fact>
     Public Sub LoadShowsTheMasterWithItsAttributes()
         Ui.Run(Sub()
@@ -117,14 +102,18 @@ Public Class BulkUpdateTests
     <Fact>
     Public Sub LoadSaysWhenThereAreNoAttributesOrRows()
         Ui.Run(Sub()
-                   Open(5).Dispose()
-                   Assert.Contains(Ui.Seen, Function(m) m.StartsWith("Attributes not found"))
+                   ' Master 5 has no attributes; main opens it once it allows the bulk update.
+                   StartTests.StartAs(5)
+                   Con.ExecuteQry("update CUSTOM_MASTER set MST_ALLOW_BULKUPDATE = 1 where MST_PK = 5", True, Nothing, 30)
                    Con.ExecuteQry("update MED_DISTRIBUTOR_MAST set is_global = 1", True, Nothing, 30)
                    Try
+                       Open(5).Dispose()
+                       Assert.Contains(Ui.Seen, Function(m) m.StartsWith("Attributes not found"))
                        Dim f = Open(11)
                        Assert.Contains(Ui.Seen, Function(m) m.StartsWith("No records found"))
                        Assert.Equal(0, f.grdData.Rows.Count)
                    Finally
+                       Con.ExecuteQry("update CUSTOM_MASTER set MST_ALLOW_BULKUPDATE = 0 where MST_PK = 5", True, Nothing, 30)
                        Con.ExecuteQry("update MED_DISTRIBUTOR_MAST set is_global = 0 where MDM_DIST_CODE <> 5", True, Nothing, 30)
                    End Try
                End Sub)

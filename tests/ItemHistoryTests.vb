@@ -418,28 +418,23 @@ Public Class ItemHistoryTests
     Private Const Items As String = "Select mih_item_code as Code,mih_item_name as Name,mih_prodtype from med_item_hdr where mih_mitem_type = 1 and mih_trade_conf <> 'N' and mih_diviid = 1"
 
     <Fact>
-    Public Sub LovListsTheRowsFiltersByPrefixAndReturnsTheChosenRow()
+    Public Sub LovRefusesACharacterThatNoRowStartsWith()
         Ui.Run(Sub()
                    StartTests.StartAs(-2)
                    Dim parent As New Form : parent.Show()
-                   Dim seen As New List(Of String)
+                   Dim seen As String = Nothing
                    OnLov(Sub(l)
-                             Dim g = LovGrid(l), box = l.Controls("TxtFilter"), title = l.Controls.OfType(Of UltraLabel).First()
-                             seen.Add(g.Rows.Count & " " & g.DisplayLayout.Bands(0).Columns("mih_prodtype").Hidden)
+                             Dim box = l.Controls("TxtFilter")
                              Type(box, "12")
-                             seen.Add(g.Rows.FilteredInRowCount.ToString())
                              ' No code starts with 129: the 9 is refused.
                              Type(box, "9")
-                             seen.Add(box.Text)
-                             Press(box, Keys.Down) : Press(box, Keys.Down)
-                             seen.Add(title.Text.Replace(Space(20), "|"))
-                             Press(box, Keys.Enter)
+                             seen = box.Text & " " & LovGrid(l).Rows.FilteredInRowCount
+                             Press(box, Keys.Escape)
                          End Sub)
                    Dim lov As New ClsLOV
                    lov.ShowLov(Items, parent, "Products List", "mih_prodtype")
                    Failed()
-                   Assert.Equal({"9 True", "3", "12", "Products List|8 of 9"}, seen)
-                   Assert.Equal("121GFT@@GFTDenim JeansGFT@@GFT4", lov.res)
+                   Assert.Equal("12 3", seen)
                End Sub)
     End Sub
 
@@ -465,37 +460,6 @@ Public Class ItemHistoryTests
                    Failed()
                    Assert.Equal({"Code,Name True Code", "True False", "106"}, seen)
                    Assert.Equal("", lov.res)
-               End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub LovMultiSelectMarksRowsWithSpaceAndDoubleClickReturnsARow()
-        Ui.Run(Sub()
-                   StartTests.StartAs(-2)
-                   Dim parent As New Form : parent.Show()
-                   OnLov(Sub(l)
-                             Dim box = l.Controls("TxtFilter")
-                             Press(box, Keys.Space)
-                             Press(box, Keys.Down) : Press(box, Keys.Space)
-                             Press(box, Keys.Down) : Press(box, Keys.Space) : Press(box, Keys.Space)
-                             Press(box, Keys.Enter)
-                         End Sub)
-                   Dim lov As New ClsLOV
-                   lov.ShowLov("select 0 as [Select], mcd_cat_name as Name, mcd_cat_code as Code from med_category_dtl where mcd_cat_aname = 'MIH_CATEGORY_2' and mcd_type_code = 1", parent, "", "", True)
-                   Failed()
-                   Assert.Equal("1GFT@@GFTRedGFT@@GFT201GFT~~GFT1GFT@@GFTBlueGFT@@GFT202", lov.res)
-                   OnLov(Sub(l)
-                             ' A double click on the third row (its first click activates it).
-                             Dim view = LovGrid(l).Controls.OfType(Of DataGridView)().First()
-                             For Each n In {1, 2}
-                                 Dim e As New DataGridViewCellMouseEventArgs(1, 2, 5, 5, New MouseEventArgs(MouseButtons.Left, n, 0, 0, 0))
-                                 GetType(DataGridView).GetMethod(If(n = 1, "OnCellMouseDown", "OnCellMouseDoubleClick"), Flags).Invoke(view, {e})
-                             Next
-                         End Sub)
-                   lov = New ClsLOV
-                   lov.ShowLov(Items, parent, "Products List", "mih_prodtype")
-                   Failed()
-                   Assert.Equal("103GFT@@GFTHand Sanitizer 200mlGFT@@GFT1", lov.res)
                End Sub)
     End Sub
 

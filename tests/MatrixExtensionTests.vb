@@ -390,17 +390,9 @@ Public Class MatrixExtensionTests
     ' second start waits in the guard's message while the first one runs on.
     <Fact>
     Public Sub SecondStartSaysTheScreenIsAlreadyOpen()
-        Dim dir = IO.Path.GetDirectoryName(GetType(frmMatrixExtension).Assembly.Location)
-        Dim runtime = IO.Path.Combine(dir, "TORREVAN")
-        If Not IO.File.Exists(runtime) Then Diagnostics.Process.Start("cp", "/proc/" & Diagnostics.Process.GetCurrentProcess().Id & "/exe " & runtime).WaitForExit()
-        Dim start = Function()
-                        Dim si As New Diagnostics.ProcessStartInfo(runtime, "TORREVAN.exe TESTDB -1 1 PRO RPOS7 1 1 1 1 0 0") With {.WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True}
-                        si.EnvironmentVariables("MONO_IOMAP") = "all"
-                        Return Diagnostics.Process.Start(si)
-                    End Function
-        Dim first = start()
+        Dim first = StartProgram("TESTDB -1 1 PRO RPOS7 1 1 1 1 0 0")
         Threading.Thread.Sleep(3000)
-        Dim second = start()
+        Dim second = StartProgram("TESTDB -1 1 PRO RPOS7 1 1 1 1 0 0")
         Dim dump As New Text.StringBuilder
         AddHandler second.OutputDataReceived, Sub(s, e)
                                                   SyncLock dump

@@ -11,13 +11,37 @@ Public Class StartTests
         Con = New classConnection(DBName)
     End Sub
 
+    ' main's two start guards, the program started as the POS starts it: employees (109) open only
+    ' without centralized security, another master only when it allows the bulk update (5 does not).
+    ' A blocked start shows its message, titled with the program's name (a failed load's is titled
+    ' with the company's), and ends at OK without opening the screen.
     <Fact>
-    Public Sub MainSequenceReadsTheSampleDatabase()
-        Ui.Run(Sub()
-                   StartAs(1)
-                   Assert.Equal("Evvevo", objAP.pAPP_CompanyName)
-                   Assert.Equal(1, CInt(Con.GetValueFromTbl("SELECT MST_ALLOW_BULKUPDATE FROM CUSTOM_MASTER WHERE MST_PK = 1", True, Nothing, 30)))
-               End Sub)
+    Public Sub MainOpensBulkUpdateOnlyPastItsStartGuards()
+        StartAs(109)
+        Con.ExecuteQry("update RSM_CONFIG set SECURITY_CONTROL = 1", True, Nothing, 30)
+        Try
+            For Each master In {"109", "5"}
+                Dim p = StartProgram("TESTDB " & master & " 1 PRO RPOS7 1 1 1 1 0 0")
+                Try
+                    Dim box = WaitForWindow("TORREVAN")
+                    Assert.NotNull(box)
+                    Assert.Null(WaitForWindow("(Employee|Manufacturer) Master", 1))
+                    Diagnostics.Process.Start("xdotool", "key --window " & box & " Return").WaitForExit()
+                    Assert.True(p.WaitForExit(20000))
+                Finally
+                    If Not p.HasExited Then p.Kill()
+                End Try
+            Next
+            Con.ExecuteQry("update RSM_CONFIG set SECURITY_CONTROL = 0", True, Nothing, 30)
+            Dim screen = StartProgram("TESTDB 109 1 PRO RPOS7 1 1 1 1 0 0")
+            Try
+                Assert.NotNull(WaitForWindow("Employee Master"))
+            Finally
+                screen.Kill()
+            End Try
+        Finally
+            Con.ExecuteQry("update RSM_CONFIG set SECURITY_CONTROL = 0", True, Nothing, 30)
+        End Try
     End Sub
 
     <Fact>

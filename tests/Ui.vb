@@ -71,6 +71,29 @@ Public Module Ui
         t.Start()
     End Sub
 
+    ' Starts the program as the POS does, with its 11 arguments, on a copy of mono named TORREVAN as
+    ' run.sh starts it, since Mono names another process after its runtime.
+    Public Function StartProgram(ByVal args As String) As Diagnostics.Process
+        Dim dir = IO.Path.GetDirectoryName(GetType(frmUpdate).Assembly.Location)
+        Dim runtime = IO.Path.Combine(dir, "TORREVAN")
+        If Not IO.File.Exists(runtime) Then Diagnostics.Process.Start("cp", "/proc/" & Diagnostics.Process.GetCurrentProcess().Id & "/exe " & runtime).WaitForExit()
+        Dim si As New Diagnostics.ProcessStartInfo(runtime, "TORREVAN.exe " & args) With {.WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True}
+        si.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Diagnostics.Process.Start(si)
+    End Function
+
+    ' The first window on the screen whose title matches title, as another program shows it
+    ' (xdotool), once it is there; Nothing when none is there within seconds.
+    Public Function WaitForWindow(ByVal title As String, Optional ByVal seconds As Integer = 30) As String
+        For i = 1 To seconds * 2
+            Dim si As New Diagnostics.ProcessStartInfo("xdotool", "search --onlyvisible --name ""^" & title & "$""") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+            Dim found = Diagnostics.Process.Start(si).StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            If found.Length > 0 Then Return found(0)
+            Threading.Thread.Sleep(500)
+        Next
+        Return Nothing
+    End Function
+
     Public Function Scalar(ByVal sql As String) As Object
         Return Con.GetValueFromTbl(sql, True, Nothing, 30)
     End Function

@@ -3,17 +3,13 @@
 ' distributor masters. A plain stand-in: it keeps the ledger edits of its open transaction.
 Namespace AccountsRetailStd
     Public Class clsGFTAccounts
-        Public Product As String
-        Public InTransaction As Boolean
         Public Ledgers As New List(Of Object())
         Public Committed As New List(Of Object())
 
         Public Sub TracDBConnection(ByVal ProdName As String)
-            Product = ProdName
         End Sub
 
         Public Sub Begin_Trans()
-            InTransaction = True
             Ledgers.Clear()
         End Sub
 
@@ -29,12 +25,10 @@ Namespace AccountsRetailStd
         Public Sub Commit_Trans()
             Committed.AddRange(Ledgers)
             Ledgers.Clear()
-            InTransaction = False
         End Sub
 
         Public Sub Rollback_Trans()
             Ledgers.Clear()
-            InTransaction = False
         End Sub
     End Class
 End Namespace
