@@ -217,7 +217,7 @@ Public Class ItemHistoryTests
                                                   Sub(cat)
                                                       Dim grd = CType(cat.Controls.Find("GrdVw", True)(0), UltraGrid)
                                                       listed.AddRange(grd.Rows.Cast(Of UltraGridRow).Select(Function(r) r.Cells(0).Text))
-                                                      ' Brand: the first and the third value (the last) marked with Space.
+                                                      ' Brand: the first value and the one two rows down (or the last) marked with Space.
                                                       OnLov(Sub(l)
                                                                 Dim box = l.Controls("TxtFilter")
                                                                 Press(box, Keys.Space)
