@@ -143,6 +143,7 @@ Public Class BulkUpdateTests
                    Key(f, Keys.Escape)
                    Assert.Equal("PARA500", Row(g, 101).Cells("Short Name").Value)
                    g.ActiveCell = Row(g, 101).Cells("Name")
+                   g.Focus()
                    Key(f, Keys.F2)
                    CType(Focused(f), TextBoxBase).Clear()
                    Key(f, Keys.Enter)
