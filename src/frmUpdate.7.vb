@@ -29,9 +29,8 @@ Partial Public Class frmUpdate
             Return Val
 
         ElseIf strDtype = "Date".ToUpper Then
-            ' ShortDate follows the current culture, so the literal's layout depends on the
-            ' machine's regional settings.
-            Return "'" & FormatDateTime(CDate(Val), DateFormat.ShortDate) & "'"
+            ' Year first, so the literal reads the same whatever the machine's regional settings.
+            Return "'" & Format(CDate(Val), "yyyy-MM-dd") & "'"
         Else
             If IsNumeric(Val) Then
                 Return Val
@@ -220,7 +219,7 @@ Partial Public Class frmUpdate
 
     Function IsValidEmail(ByVal strIn As String) As Boolean
         Return Regex.IsMatch(strIn,
-                   "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)$")
+                   "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,}|[0-9]{1,3})(\]?)$")
     End Function
 
     Private Sub btnClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClear.Click
@@ -271,7 +270,8 @@ Partial Public Class frmUpdate
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "MELLANIA Bulk Update")
+            WriteErrorLog(ex.Message, True, "frmUpdate", "RefreshData", False, "")
         End Try
     End Sub
 

@@ -409,6 +409,23 @@ Public Class BulkUpdateTests
                End Sub)
     End Sub
 
+    ' A date literal keeps its date on a machine whose regional settings put the day first.
+    <Fact>
+    Public Sub DateLiteralKeepsItsDateOnADayFirstMachine()
+        Ui.Run(Sub()
+                   Dim f = Open(1)
+                   Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+                   Dim literal As String
+                   Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+                   Try
+                       literal = f.FormatQryValue("Launch Date", Row(f.grdData, 101).Cells("Launch Date").Value)
+                   Finally
+                       Threading.Thread.CurrentThread.CurrentCulture = culture
+                   End Try
+                   Assert.Equal(1, CInt(Scalar("select count(*) from med_item_hdr where MIH_ITEM_CODE = 101 and MIH_LAUNCH_DATE = " & literal)))
+               End Sub)
+    End Sub
+
     ' Vertical 44 asks which items to load: AP items (codes below 500000) may change only their
     ' tax codes and quantities, the other items everything the attributes allow.
     <Fact>
