@@ -165,7 +165,7 @@ Partial Public Class frmUpdate
                     area_code = dt_get_details.Rows(0).Item("mdm_area_code")
                     dist_type_code = dt_get_details.Rows(0).Item("mdm_currency_id")
                     stat = dt_get_details.Rows(0).Item("mdm_tag").ToString
-                    led_type_code = dt_get_details.Rows(0).Item("mdm_type_code")
+                    led_type_code = Val(dt_get_details.Rows(0).Item("mdm_type_code").ToString)
                     place = dt_get_details.Rows(0).Item("MDM_PLACE").ToString
                     loc_type = IIf(IsDBNull(dt_get_details.Rows(0).Item("MDM_GSTNO").ToString), "", Trim(dt_get_details.Rows(0).Item("MDM_GSTNO").ToString))
                     strxmlstring = IIf(IsDBNull(dt_get_details.Rows(0).Item("MDM_AADHAR_NO").ToString), "", Trim(dt_get_details.Rows(0).Item("MDM_AADHAR_NO").ToString))
