@@ -210,6 +210,9 @@ Partial Public Class frmUpdate
 
                     Dim sr As New StreamReader(folderName & "\" & filename)
                     layoutvalue = sr.ReadToEnd()
+                    sr.Close()
+                    ' The temporary XML file is removed once its contents are read.
+                    System.IO.File.Delete(folderName & "\" & filename)
                     Dim sSql As String
                     ' One layout row per MStPk: it is updated if present, otherwise inserted.
                     If Con.GetValueFromTbl("Select count(*) from med_grid_layout where mgl_mst_pk=" & MStPk, False, Nothing, 30) > 0 Then
@@ -218,10 +221,7 @@ Partial Public Class frmUpdate
                         sSql = "insert into med_grid_layout(mgl_mst_pk,mgl_value) values(" & MStPk & ",'" & Replace(layoutvalue, "'", "''") & "')"
                     End If
                     Con.ExecuteQry(sSql, True, Nothing, 30000)
-                    sr.Close()
                 End If
-                ' The temporary XML file is removed once its contents are in the database.
-                System.IO.File.Delete(folderName & "\" & filename)
             End If
 
         Catch ex As Exception

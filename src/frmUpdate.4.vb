@@ -135,10 +135,10 @@ Partial Public Class frmUpdate
                         catList = catList.Replace("param1", MstMainCol)
                         ' Only the first select expression is kept, because a subquery in the
                         ' select list may return just one column. For example, "select a, b from t
-                        ' where k=param1" becomes "select a from t where k=<main col>". A
-                        ' lowercase "from" must follow the comma, or Substring fails.
+                        ' where k=param1" becomes "select a from t where k=<main col>". A "from",
+                        ' in any case, must follow the comma, or Substring fails.
                         If catList.Contains(",") Then
-                            catList = catList.Substring(0, catList.IndexOf(",")) & " " & catList.Substring(catList.IndexOf("from"))
+                            catList = catList.Substring(0, catList.IndexOf(",")) & " " & catList.Substring(catList.IndexOf("from", StringComparison.OrdinalIgnoreCase))
 
                         End If
                         SelQry = SelQry & Space(1) & "(" & catList & ") as ["

@@ -315,11 +315,11 @@ Partial Public Class frmUpdate
                 AddHandler txtsrch.KeyDown, AddressOf modwnd_keydown
                 ' ShowDialog blocks until the dialog closes. Col2Focus has been set by then.
                 ModWndw.ShowDialog()
+                ModWndw.Dispose()
                 If Col2Focus <> "" Then
                     Dim rowindex As Integer
-                    ' If the active row's index is -1, the field is looked for in the row at index
-                    ' 1.
-                    rowindex = IIf(Me.grdData.ActiveCell.Row.Index = -1, 1, Me.grdData.ActiveCell.Row.Index)
+                    ' If the active row's index is -1, the field is looked for in the first row.
+                    rowindex = IIf(Me.grdData.ActiveCell.Row.Index = -1, 0, Me.grdData.ActiveCell.Row.Index)
                     ' The typed name must match a cell key exactly. Otherwise focus does not move.
                     If Me.grdData.Rows(rowindex).Cells.Exists(Col2Focus) Then
                         Me.grdData.ActiveCell = Me.grdData.Rows(rowindex).Cells.Item(Col2Focus)

@@ -192,6 +192,7 @@ Partial Public Class frmUpdate
 
         'Show the Form.
         ModWndw.ShowDialog()
+        ModWndw.Dispose()
     End Sub
     ''' <summary>
     ''' This handler is attached only to the help text box. It does not handle keys that raise no
@@ -257,7 +258,8 @@ Partial Public Class frmUpdate
             ' gone.
             RefreshData()
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "MELLANIA Bulk Update")
+            WriteErrorLog(ex.Message, True, "frmUpdate", "btnlayout_Click", False, "")
         End Try
     End Sub
     ''' <summary>
