@@ -70,7 +70,7 @@ Public Class ClsCategoryBuilder
 
         With con
             Dim tblcat As DataTable = .GetDataTable("Select MCH_CAT_ANAME,MCH_CAT_DISPLAY_NAME from med_category_hdr with (nolock)where mch_type_Code = " & CStr(DeptID) & " and mch_cat_enabled='Y' order by 1 ", Nothing)
-            ReDim CategoryHeader(10, 1)
+            ReDim CategoryHeader(tblcat.Rows.Count, 1)
             TotCategoryEnabled = 0
             Dim rowcat As Object
             For Each rowcat In tblcat.Rows
@@ -168,10 +168,10 @@ Public Class ClsCategoryBuilder
                             If CatCodeselected <> "" Then
                                 CatCodeselected = CatCodeselected & " and "
                             End If
-                            ' The clause uses the prefix plus the last character of the internal
-                            ' name. Prefix "cat", name "ATTR3" and codes "5,7" give "cat3 in
-                            ' (5,7)". Two rows give "(cat3 in (5,7) and cat1 in (2))".
-                            CatCodeselected = CatCodeselected & CatPrefix & groupr.Cells("CatAName").Text.Substring(groupr.Cells("CatAName").Text.Length - 1) & " in (" & groupr.Cells("CatCode").Text & ")"
+                            ' The clause uses the prefix plus the number that ends the internal
+                            ' name. Prefix "cat", name "ATTR13" and codes "5,7" give "cat13 in
+                            ' (5,7)". Two rows give "(cat13 in (5,7) and cat1 in (2))".
+                            CatCodeselected = CatCodeselected & CatPrefix & Regex.Match(groupr.Cells("CatAName").Text, "\d+$").Value & " in (" & groupr.Cells("CatCode").Text & ")"
 
                         End If
                     Next

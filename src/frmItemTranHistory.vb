@@ -186,8 +186,8 @@ Public Class frmItemTranHistory
                     GrdHdr.Focus()
                 End If
                 TmpLOV = Nothing
-                ' Runs whether or not a location was picked, so any item, category, distributor or
-                ' date choice is wiped even when the list is cancelled.
+                ' Runs whether or not a location was picked, so any item, category, distributor,
+                ' manufacturer or date choice is wiped even when the list is cancelled.
                 Call ClearHeader()
             ElseIf GrdHdr.ActiveRow.Cells(0).Text.Contains("Department") Then
                 Dim TmpLOV As New ClsLOV
@@ -205,8 +205,8 @@ Public Class frmItemTranHistory
                 TmpLOV = Nothing
             ElseIf GrdHdr.ActiveRow.Cells(0).Text = "Distributor" Then
                 ' Clearing runs before the list opens. Choosing a distributor therefore always
-                ' discards the item, category and date selections, even if the list is then
-                ' cancelled.
+                ' discards the item, category, manufacturer and date selections, even if the list
+                ' is then cancelled.
                 Call ClearHeader()
                 Dim TmpLOV As New ClsLOV
                 TmpLOV.ShowLov(ClsBus.getSuppList, Me, "Distributor Details", "", False, "", "")
@@ -623,12 +623,13 @@ Public Class frmItemTranHistory
         GrdHdr.DataSource = DtSrcHead
     End Sub
     ''' <summary>
-    ''' Resets the item, category, distributor and date selections held in ClsBus. Company,
-    ''' division, location, department and PropManufactCode are left as they are.
+    ''' Resets the item, category, distributor, manufacturer and date selections held in ClsBus.
+    ''' Company, division, location and department are left as they are.
     ''' </summary>
     Sub ClearHeader()
         ClsBus.PropSuppCode = ""
         ClsBus.PropSuppName = ""
+        ClsBus.PropManufactCode = ""
         ClsBus.PropFromDate = ""
         ClsBus.PropFromDate = ""
         ClsBus.PropToDate = ""

@@ -98,6 +98,15 @@ Public Class ItemHistoryTests
         Return CType(lov.Controls("GrdMain"), UltraGrid)
     End Function
 
+    ' Acts on the category list's grid once the list is open, then presses Ok.
+    Private Shared Sub OnCategories(act As Action(Of UltraGrid))
+        OnShown(Function(x) x.Controls.ContainsKey("pan1"),
+                Sub(cat)
+                    act(CType(cat.Controls.Find("GrdVw", True)(0), UltraGrid))
+                    CType(cat.Controls.Find("btnOk", True)(0), UltraButton).PerformClick()
+                End Sub)
+    End Sub
+
     ' Picks a row of the list that Enter opens on a filter row.
     Private Shared Sub Choose(f As frmItemTranHistory, row As Integer, prefix As String, Optional downs As Integer = 1)
         f.GrdHdr.ActiveRow = f.GrdHdr.Rows(row)
@@ -213,9 +222,7 @@ Public Class ItemHistoryTests
                    Dim chooseBrands = Sub()
                                           f.GrdHdr.ActiveRow = f.GrdHdr.Rows(5)
                                           listed.Clear()
-                                          OnShown(Function(x) x.Controls.ContainsKey("pan1"),
-                                                  Sub(cat)
-                                                      Dim grd = CType(cat.Controls.Find("GrdVw", True)(0), UltraGrid)
+                                          OnCategories(Sub(grd)
                                                       listed.AddRange(grd.Rows.Cast(Of UltraGridRow).Select(Function(r) r.Cells(0).Text))
                                                       ' Brand: the first value and the one two rows down (or the last) marked with Space.
                                                       OnLov(Sub(l)
@@ -225,7 +232,6 @@ Public Class ItemHistoryTests
                                                                 Press(box, Keys.Enter)
                                                             End Sub)
                                                       Press(grd, Keys.Enter)
-                                                      CType(cat.Controls.Find("btnOk", True)(0), UltraButton).PerformClick()
                                                   End Sub)
                                           Press(f.GrdHdr, Keys.Enter)
                                           Failed()
@@ -244,6 +250,40 @@ Public Class ItemHistoryTests
                        Assert.Equal("(mih_category_1 in (102,103))", Bus(f).PropCatCode)
                    Finally
                        Con.ExecuteQry("delete from med_category_dtl_matrix where MCDM_ITEM_CODE = 500101")
+                   End Try
+               End Sub)
+    End Sub
+
+    ' Twelve categories with matrix rows are listed; the tenth keeps both digits of its column.
+    <Fact>
+    Public Sub CategoryListTakesTwelveCategories()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   Dim extra = Enumerable.Range(6, 9)
+                   Con.ExecuteQry("insert into med_category_hdr values " & String.Join(",", extra.Select(Function(n) $"(1, 'MIH_CATEGORY_{n}', 'Extra {n}', 'Y', {n})")))
+                   Con.ExecuteQry("insert into med_category_dtl_matrix values " & String.Join(",", extra.Select(Function(n) $"(999, 'MIH_CATEGORY_{n}', 1010)")))
+                   Con.ExecuteQry("insert into med_category_dtl values (1010, 'Tenth', 'MIH_CATEGORY_10', 1, 'TN')")
+                   Try
+                       Dim listed As Integer
+                       f.GrdHdr.ActiveRow = f.GrdHdr.Rows(5)
+                       OnCategories(Sub(grd)
+                                   listed = grd.Rows.Count
+                                   grd.ActiveRow = grd.Rows.Cast(Of UltraGridRow).First(Function(r) r.Cells(0).Text = "Extra 10")
+                                   grd.ActiveCell = grd.ActiveRow.Cells(1)
+                                   OnLov(Sub(l)
+                                             Press(l.Controls("TxtFilter"), Keys.Space)
+                                             Press(l.Controls("TxtFilter"), Keys.Enter)
+                                         End Sub)
+                                   Press(grd, Keys.Enter)
+                               End Sub)
+                       Press(f.GrdHdr, Keys.Enter)
+                       Failed()
+                       Assert.Equal(12, listed)
+                       Assert.Equal("(mih_category_10 in (1010))", Bus(f).PropCatCode)
+                   Finally
+                       Con.ExecuteQry("delete from med_category_hdr where MCH_CAT_DISPLAY_NAME like 'Extra%'")
+                       Con.ExecuteQry("delete from med_category_dtl_matrix where MCDM_ITEM_CODE = 999")
+                       Con.ExecuteQry("delete from med_category_dtl where MCD_CAT_CODE = 1010")
                    End Try
                End Sub)
     End Sub
@@ -396,10 +436,11 @@ Public Class ItemHistoryTests
         Ui.Run(Sub()
                    Dim f = Open()
                    Choose(f, 6, "City")
+                   Choose(f, 7, "Urban")
                    Enter(f, 4, "UW0001")
                    f.BtnClear.PerformClick() : Ui.Pump()
-                   Assert.Equal({"", "", "Sunrise Retail Pvt Ltd"}, {Hdr(f, 4), Hdr(f, 6), Hdr(f, 0)})
-                   Assert.Equal({"", ""}, {Bus(f).PropBarCode, Bus(f).PropSuppCode})
+                   Assert.Equal({"", "", "", "Sunrise Retail Pvt Ltd"}, {Hdr(f, 4), Hdr(f, 6), Hdr(f, 7), Hdr(f, 0)})
+                   Assert.Equal({"", "", ""}, {Bus(f).PropBarCode, Bus(f).PropSuppCode, Bus(f).PropManufactCode})
                    Assert.Equal("", f.grdDetails.Rows(0).Cells("Item Code").Text)
                    Assert.Equal(4, f.GrdHdr.ActiveRow.Index)
                    f.BtnFilter.PerformClick() : Ui.Pump()
