@@ -142,6 +142,7 @@ Public Class ClsCategoryBuilder
         AddHandler FrmCat.Load, AddressOf FrmCat_load
         ' Blocks until the form closes, so callers read CatCodeselected only after this returns.
         FrmCat.ShowDialog()
+        FrmCat.Dispose()
 
     End Sub
 

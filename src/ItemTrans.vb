@@ -228,8 +228,8 @@ Friend Class ItemTrans
         Else
             Return lastItemStock
         End If
-        lastItemStock = Con.GetValueFromTbl("Select mih_item_tot_stock from med_item_hdr with (nolock) where mih_item_code = " & lastItemCode)
-        Return Format(Val(lastItemStock), "0.00")
+        lastItemStock = Format(Val(Con.GetValueFromTbl("Select mih_item_tot_stock from med_item_hdr with (nolock) where mih_item_code = " & lastItemCode)), "0.00")
+        Return lastItemStock
     End Function
     Function getDepList() As String
         Dim Qstring As String = "Select MTM_TYPE_NAME,MTM_TYPE_CODE FROM MED_TYPE_MASTER WHERE MTM_TYPE_ACTIVE='Y' and mtm_supported = 'Y' "

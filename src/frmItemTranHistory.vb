@@ -38,6 +38,8 @@ Public Class frmItemTranHistory
                 GrdHdr.ActiveCell.Activate()
                 GrdHdr.Focus()
             Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "Item transaction history")
+                Me.Close()
             Finally
                 SerFlag = True
             End Try
@@ -52,11 +54,13 @@ Public Class frmItemTranHistory
                 Me.Text = "ITEM TRANSACTION HISTORY"
                 ClsBus.PropInvType = 2
                 LoadHeader()
+                ClearHeader()
                 columnHeader()
             ElseIf Me.Text = "ITEM TRANSACTION HISTORY" Then
                 Me.Text = "Item Transaction History"
                 ClsBus.PropInvType = 1
                 LoadHeader()
+                ClearHeader()
                 columnHeader()
             End If
         End If
@@ -75,11 +79,10 @@ Public Class frmItemTranHistory
         panBottom.Height = 75
         panBottom.Width = PanArea.Width
         panBottom.Location = New Point(0, Me.Height - 75)
-        ' Assumes the filter panel is shown. BtnFilter_Click redoes this layout with a zero top
-        ' height when it is hidden.
-        PanMid.Height = PanArea.Height - PanTop.Height - panBottom.Height - 2
+        ' A hidden filter panel counts as zero height, as in BtnFilter_Click.
+        PanMid.Height = PanArea.Height - IIf(PanTop.Visible, PanTop.Height, 0) - panBottom.Height - 2
         PanMid.Width = PanArea.Width
-        PanMid.Location = New Point(1, PanTop.Height)
+        PanMid.Location = New Point(1, IIf(PanTop.Visible, PanTop.Height, 0))
         grdDetails.Height = PanMid.Height
         grdDetails.Width = PanMid.Width
         grdDetails.Location = New Point(1, 0)
@@ -143,14 +146,17 @@ Public Class frmItemTranHistory
                     ' index 1 is the code.
                     Dim RetVal() As String = Regex.Split(TmpLOV.res, "GFT@@GFT")
                     ClsBus.PropCompid = RetVal(0)
+                    ClsBus.PropCompName = RetVal(1)
                     GrdHdr.ActiveRow.Cells(1).Value = RetVal(1)
                     ' A new company makes the old division and location ids meaningless. Both are
                     ' reset to "0", the all value, and rows Index + 1 and Index + 2 show the
                     ' matching labels.
                     ClsBus.PropDiviid = "0"
-                    GrdHdr.Rows(GrdHdr.ActiveRow.Index + 1).Cells(1).Value = "<All Division>"
+                    ClsBus.PropDiviName = "<All Division>"
+                    GrdHdr.Rows(GrdHdr.ActiveRow.Index + 1).Cells(1).Value = ClsBus.PropDiviName
                     ClsBus.PropLocid = "0"
-                    GrdHdr.Rows(GrdHdr.ActiveRow.Index + 2).Cells(1).Value = "<All Location>"
+                    ClsBus.ProplocName = "<All Location>"
+                    GrdHdr.Rows(GrdHdr.ActiveRow.Index + 2).Cells(1).Value = ClsBus.ProplocName
                     GrdHdr.PerformAction(Infragistics.Win.UltraWinGrid.UltraGridAction.NextRow)
                     e.Handled = True
                 Else
@@ -164,6 +170,7 @@ Public Class frmItemTranHistory
                 If TmpLOV.res <> "" Then
                     Dim RetVal() As String = Regex.Split(TmpLOV.res, "GFT@@GFT")
                     ClsBus.PropDiviid = RetVal(0)
+                    ClsBus.PropDiviName = RetVal(1)
                     GrdHdr.ActiveRow.Cells(1).Value = RetVal(1)
                     GrdHdr.PerformAction(Infragistics.Win.UltraWinGrid.UltraGridAction.NextRow)
                     e.Handled = True
@@ -178,6 +185,7 @@ Public Class frmItemTranHistory
                 If TmpLOV.res <> "" Then
                     Dim RetVal() As String = Regex.Split(TmpLOV.res, "GFT@@GFT")
                     ClsBus.PropLocid = RetVal(0)
+                    ClsBus.ProplocName = RetVal(1)
                     GrdHdr.ActiveRow.Cells(1).Value = RetVal(1)
                     GrdHdr.PerformAction(Infragistics.Win.UltraWinGrid.UltraGridAction.NextRow)
                     e.Handled = True
@@ -539,6 +547,7 @@ Public Class frmItemTranHistory
                 GrdHdr.Focus()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Item transaction history")
         End Try
     End Sub
     Private Sub BtnClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnClear.Click
