@@ -487,7 +487,7 @@ Public Class frmItemTranHistory
     End Sub
     Private Sub BtnFilter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnFilter.Click
         ' The button caption holds the shown/hidden state. The layout below repeats the resize
-        ' logic but allows for the hidden top panel.
+        ' logic, the hidden top panel counting as zero height.
         If BtnFilter.Text.Contains("Hide") Then
             PanTop.Visible = False
             BtnFilter.Text = "&Show Filter" & vbCrLf & "F8"
