@@ -262,14 +262,14 @@ Module modcommon
         If DT.Rows.Count > 0 Then
             Return WriteToHash(DT, "MULEAN")
         End If
-        QUERY = "select mme_item_code as CODE,MME_CAT1 as C1,MME_CAT1 as C2,MME_CAT1 as C3,MME_CAT1 as C4," & _
-                "MME_CAT1 as C5,MME_CAT1 as C6,MME_CAT1 as C7,MME_CAT1 as C8,MME_CAT1 as C9," & _
-                "MME_CAT1 as C10 from MED_MATRIX_EXTN with (nolock) where mme_eancode ='" & Barcode & "'"
+        QUERY = "select mme_item_code as CODE,MME_CAT1 as C1,MME_CAT2 as C2,MME_CAT3 as C3,MME_CAT4 as C4," & _
+                "MME_CAT5 as C5,MME_CAT6 as C6,MME_CAT7 as C7,MME_CAT8 as C8,MME_CAT9 as C9," & _
+                "MME_CAT10 as C10 from MED_MATRIX_EXTN with (nolock) where mme_eancode ='" & Barcode & "'"
         DT = Con.GetDataTable(QUERY, Nothing)
         If DT.Rows.Count > 0 Then
             Return WriteToHash(DT, "MATEAN")
         End If
-        QUERY = "select mih_item_code as CODE,(mih_item_tot_stock + mih_item_temp_stock) as STOCK,mih_mrp as SellRate from med_item_hdr with (nolock) where cast(mih_item_code as varchar)='" & Barcode & "' or mih_item_alias ='" & Barcode & "' or mih_item_name_short ='" & Barcode & "' " & IIf(filterstring.Trim <> "", " and " & filterstring, "")
+        QUERY = "select mih_item_code as CODE,(mih_item_tot_stock + mih_item_temp_stock) as STOCK,mih_mrp as SellRate from med_item_hdr with (nolock) where (cast(mih_item_code as varchar)='" & Barcode & "' or mih_item_alias ='" & Barcode & "' or mih_item_name_short ='" & Barcode & "') " & IIf(filterstring.Trim <> "", " and " & filterstring, "")
         DT = Con.GetDataTable(QUERY, Nothing)
         If DT.Rows.Count > 0 Then
             Return WriteToHash(DT, "ITEM")

@@ -296,6 +296,23 @@ Public Class ItemHistoryTests
                End Sub)
     End Sub
 
+    ' A matrix EAN gives each of its categories; an item of another company is not found by its alias.
+    <Fact>
+    Public Sub BarcodeScanGivesTheMatrixCategoriesAndKeepsToTheCompany()
+        Ui.Run(Sub()
+                   StartTests.StartAs(-2)
+                   Dim h = Barcode_Scanning("8902000001201", "1")
+                   Assert.Equal("MATEAN 101 201 301", String.Join(" ", h("Type"), h("C1"), h("C2"), h("C3")))
+                   Con.ExecuteQry("update med_item_hdr set mih_compid = 2 where mih_item_code = 130")
+                   Try
+                       Assert.Equal(0, Barcode_Scanning("RS", "1").Count)
+                       Assert.Equal("130", CStr(Barcode_Scanning("RS", "2")("CODE")))
+                   Finally
+                       Con.ExecuteQry("update med_item_hdr set mih_compid = 1 where mih_item_code = 130")
+                   End Try
+               End Sub)
+    End Sub
+
     ' ---------------------------------------------------------------- 4. dates
 
     <Fact>
