@@ -106,7 +106,7 @@ Public Class ClsLOV
     Public Sub ShowLov(ByVal qry As String, ByVal parent As Form, ByVal Title As String, Optional ByVal HiddenColIndex As String = "", Optional ByVal MultiSelect As Boolean = False, Optional ByVal SelectedCodes As String = "", Optional ByVal MainColumn As String = "")
         Dim I As Int32
         DtRes = Con.GetDataTable(qry, Nothing)
-        If DtRes.Rows.Count = 0 Or DtRes Is Nothing Then
+        If DtRes Is Nothing OrElse DtRes.Rows.Count = 0 Then
             MsgBox("No records found" & Space(20))
             Exit Sub
         End If
@@ -124,7 +124,7 @@ Public Class ClsLOV
         End If
 
 
-        For I = 0 To GrdMain.DisplayLayout.Bands(0).Columns.Count
+        For I = 0 To GrdMain.DisplayLayout.Bands(0).Columns.Count - 1
             If GrdMain.DisplayLayout.Bands(0).Columns(I).Hidden = False And GrdMain.DisplayLayout.Bands(0).Columns(I).Key <> "Select" Then
                 FilterColindex = GrdMain.DisplayLayout.Bands(0).Columns(I).Index
                 Exit For
@@ -137,13 +137,14 @@ Public Class ClsLOV
         End If
         ' ShowDialog blocks until the pop-up closes. The caller reads res afterwards.
         Frm.ShowDialog()
+        Frm.Dispose()
 
 
     End Sub
     Public Sub ShowLov(ByVal qry As String, ByVal location As FormStartPosition, ByVal Title As String, Optional ByVal HiddenColIndex As String = "", Optional ByVal MultiSelect As Boolean = False, Optional ByVal SelectedCodes As String = "", Optional ByVal MainColumn As String = "")
         Dim I As Int32
         DtRes = Con.GetDataTable(qry, Nothing)
-        If DtRes.Rows.Count = 0 Or DtRes Is Nothing Then
+        If DtRes Is Nothing OrElse DtRes.Rows.Count = 0 Then
             MsgBox("No records found" & Space(20))
             Exit Sub
         End If
@@ -156,7 +157,7 @@ Public Class ClsLOV
         End If
 
 
-        For I = 0 To GrdMain.DisplayLayout.Bands(0).Columns.Count
+        For I = 0 To GrdMain.DisplayLayout.Bands(0).Columns.Count - 1
             If GrdMain.DisplayLayout.Bands(0).Columns(I).Hidden = False And GrdMain.DisplayLayout.Bands(0).Columns(I).Key <> "Select" Then
                 FilterColindex = GrdMain.DisplayLayout.Bands(0).Columns(I).Index
                 Exit For
@@ -168,7 +169,7 @@ Public Class ClsLOV
             LblHdr.Text = Title
         End If
         Frm.ShowDialog()
-
+        Frm.Dispose()
 
     End Sub
 
@@ -445,7 +446,8 @@ Public Class ClsLOV
             lstSender = CType(sender, CheckedListBox)
             If e.KeyCode = Keys.Enter Then
                 GrdMain.BeginUpdate()
-                FilterColindex = CType(lstSender.SelectedIndex, Int16)
+                ' The list holds only the shown columns, so the chosen key gives the grid column.
+                FilterColindex = GrdMain.DisplayLayout.Bands(0).Columns(lstSender.SelectedItem.ToString).Index
                 ' The second argument of Add is the descending flag. A column not yet sorted is
                 ' added as descending and other sorts stay. Pressing Enter again on a sorted
                 ' column clears every listed sort and flips its direction.

@@ -490,4 +490,26 @@ Public Class ItemHistoryTests
                    Assert.True(String.IsNullOrEmpty(lov.res))
                End Sub)
     End Sub
+
+    ' With a hidden column ahead of the listed ones, the filter takes the column chosen in the list.
+    <Fact>
+    Public Sub LovFiltersOnTheChosenColumnPastAHiddenOne()
+        Ui.Run(Sub()
+                   StartTests.StartAs(-2)
+                   Dim seen As String = Nothing
+                   OnLov(Sub(l)
+                             Dim box = l.Controls("TxtFilter")
+                             Press(box, Keys.ControlKey Or Keys.Control)
+                             Dim cols = l.Controls.OfType(Of CheckedListBox)().First()
+                             Press(cols, Keys.Down) : Press(cols, Keys.Enter)
+                             Type(box, "W")
+                             seen = box.Text & " " & String.Join(",", LovGrid(l).Rows.GetFilteredInNonGroupByRows().Select(Function(r) r.Cells("Code").Text))
+                             Press(box, Keys.Escape)
+                         End Sub)
+                   Dim lov As New ClsLOV
+                   lov.ShowLov(Items.Replace("Select ", "Select mih_prodtype as Kind,"), New Form, "Products List", "Kind,mih_prodtype")
+                   Failed()
+                   Assert.Equal("W 106", seen)
+               End Sub)
+    End Sub
 End Class
