@@ -195,7 +195,7 @@ Friend Class classConnection
             End If
 
             If ModEncrypt.fndecript(getLocalData("sqltype", "LOCAL"), "<ENCRYPTION_KEY>").ToString.ToLower = "localdb" Then
-                CmdSql = New OleDb.OleDbCommand(SQLCONN)
+                CmdSql = New OleDb.OleDbCommand(Spname, SQLCONN)
             Else
                 CmdSql = New SqlClient.SqlCommand
                 CmdSql.Connection = SQLCONN
@@ -212,9 +212,13 @@ Friend Class classConnection
                 CmdSql.Parameters.Add(errString.Key, Data.SqlDbType.Int).value = errString.Value
             Next
 
-            ' Output parameters are returned as NVarChar of up to 200 characters.
+            ' Output parameters are returned as NVarChar of up to 200 characters, made by the
+            ' command itself so they suit either provider.
             For Each errString In output
-                Dim sqlps As New SqlClient.SqlParameter(errString.Key, SqlDbType.NVarChar, 200)
+                Dim sqlps As Object = CmdSql.CreateParameter()
+                sqlps.ParameterName = errString.Key
+                sqlps.DbType = DbType.String
+                sqlps.Size = 200
                 sqlps.Direction = ParameterDirection.Output
                 CmdSql.Parameters.Add(sqlps)
             Next
@@ -224,7 +228,7 @@ Friend Class classConnection
             ' its own Keys would invalidate the enumerator.
             aStrings = New List(Of String)(resultDictionarye.Keys)
             For Each i In aStrings
-                output(i) = CmdSql.Parameters.Item(CmdSql.Parameters.Count - 1).Value
+                output(i) = CmdSql.Parameters.Item(i).Value
             Next
 
         Catch SqlEx As SqlClient.SqlException
