@@ -73,7 +73,7 @@ Module common_connection
 
 
             ElseIf Trim(UCase(env)) = "VB" Then
-                If sql_type = "localdb" Then
+                If sql_type.ToLower = "localdb" Then
                     connectionString = "Provider=SQLNCLI11;Data Source=(localdb)\mygft;Integrated Security=SSPI;Initial Catalog=" & DB_name & ""
 
                 Else
@@ -108,6 +108,7 @@ Module common_connection
                 objReg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & strReg, True)
                 If Not objReg Is Nothing Then
                     iniPath = objReg.GetValue("RPOS7PATH") & "\localdata.ini"
+                    objReg.Close()
                 End If
 
             ElseIf Trim(UCase(pname)) = "RPOS6" Or Trim(UCase(pname)) = "RPOS6.5" Then
@@ -115,18 +116,21 @@ Module common_connection
                 objReg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & strReg, True)
                 If Not objReg Is Nothing Then
                     iniPath = objReg.GetValue("RPOSPATH") & "\localdata.ini"
+                    objReg.Close()
                 End If
             ElseIf Trim(UCase(pname)) = "NT" Then
                 Dim objReg As Microsoft.Win32.RegistryKey
                 objReg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Evvevo", True)
                 If Not objReg Is Nothing Then
                     iniPath = objReg.GetValue("NTPATH") & "\localdata.ini"
+                    objReg.Close()
                 End If
             ElseIf Trim(UCase(pname)) = "DE" Or Trim(UCase(pname)) = "DE6" Then
                 Dim objReg As Microsoft.Win32.RegistryKey
                 objReg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Evvevo", True)
                 If Not objReg Is Nothing Then
                     iniPath = objReg.GetValue("DEPATH") & "\localdata.ini"
+                    objReg.Close()
                 End If
             End If
 

@@ -120,6 +120,7 @@ Module modApplicationPropertyInit_dotNet
             regKey = Registry.CurrentUser.OpenSubKey("Software\" & strApplicationName, True)
             If regKey IsNot Nothing Then authFile = regKey.GetValue("DEPATH") & "\auth.cfg"
         End If
+        If regKey IsNot Nothing Then regKey.Close()
 
         ' An unlisted product name leaves authFile empty, so nothing is applied. A missing file
         ' keeps the component's own dealer details.

@@ -289,6 +289,7 @@ Module modcommon
             If System.IO.File.Exists(strpath & "\" & fname) Then
                 Dim sr As New System.IO.StreamReader(strpath & "\" & fname)
                 Dim strxml As String = sr.ReadToEnd.Replace("'", "''")
+                sr.Close()
                 Dim strsql As String
                 If Con.GetValueFromTbl("Select count(*) from med_grid_layout where mgl_mst_pk=" & MStPk, True, Nothing, 30) > 0 Then
                     strsql = "update med_grid_layout set mgl_value ='" & strxml & "' where mgl_mst_pk=" & MStPk & " "
@@ -296,7 +297,6 @@ Module modcommon
                     strsql = "insert into med_grid_layout(mgl_mst_pk,mgl_value) values(" & MStPk & ",'" & strxml & "')"
                 End If
                 Con.ExecuteQry(strsql, True, Nothing, 30000)
-                sr.Close()
             End If
             System.IO.File.Delete(strpath & "\" & fname)
         Catch ex As Exception
@@ -330,7 +330,8 @@ Module modcommon
 
             myConnString = System.Environment.GetCommandLineArgs
 
-            If myConnString.Length = 0 Then
+            ' The first entry is the program itself, then the 11 arguments.
+            If myConnString.Length < 12 Then
                 MsgBox("Can't Start. Please check arguments!", MsgBoxStyle.Critical)
                 End
             End If
@@ -348,6 +349,7 @@ Module modcommon
         Catch ex As Exception
             MsgBox("Argument Missing")
             ErrorHandler.WriteErrorLog(ex.Message, True, "modCommon", "getConnString", False, "")
+            End
         End Try
     End Sub
 
