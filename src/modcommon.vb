@@ -262,14 +262,14 @@ Module modcommon
         If DT.Rows.Count > 0 Then
             Return WriteToHash(DT, "MULEAN")
         End If
-        QUERY = "select mme_item_code as CODE,MME_CAT1 as C1,MME_CAT1 as C2,MME_CAT1 as C3,MME_CAT1 as C4," & _
-                "MME_CAT1 as C5,MME_CAT1 as C6,MME_CAT1 as C7,MME_CAT1 as C8,MME_CAT1 as C9," & _
-                "MME_CAT1 as C10 from MED_MATRIX_EXTN with (nolock) where mme_eancode ='" & Barcode & "'"
+        QUERY = "select mme_item_code as CODE,MME_CAT1 as C1,MME_CAT2 as C2,MME_CAT3 as C3,MME_CAT4 as C4," & _
+                "MME_CAT5 as C5,MME_CAT6 as C6,MME_CAT7 as C7,MME_CAT8 as C8,MME_CAT9 as C9," & _
+                "MME_CAT10 as C10 from MED_MATRIX_EXTN with (nolock) where mme_eancode ='" & Barcode & "'"
         DT = Con.GetDataTable(QUERY, Nothing)
         If DT.Rows.Count > 0 Then
             Return WriteToHash(DT, "MATEAN")
         End If
-        QUERY = "select mih_item_code as CODE,(mih_item_tot_stock + mih_item_temp_stock) as STOCK,mih_mrp as SellRate from med_item_hdr with (nolock) where cast(mih_item_code as varchar)='" & Barcode & "' or mih_item_alias ='" & Barcode & "' or mih_item_name_short ='" & Barcode & "' " & IIf(filterstring.Trim <> "", " and " & filterstring, "")
+        QUERY = "select mih_item_code as CODE,(mih_item_tot_stock + mih_item_temp_stock) as STOCK,mih_mrp as SellRate from med_item_hdr with (nolock) where (cast(mih_item_code as varchar)='" & Barcode & "' or mih_item_alias ='" & Barcode & "' or mih_item_name_short ='" & Barcode & "') " & IIf(filterstring.Trim <> "", " and " & filterstring, "")
         DT = Con.GetDataTable(QUERY, Nothing)
         If DT.Rows.Count > 0 Then
             Return WriteToHash(DT, "ITEM")
@@ -289,6 +289,7 @@ Module modcommon
             If System.IO.File.Exists(strpath & "\" & fname) Then
                 Dim sr As New System.IO.StreamReader(strpath & "\" & fname)
                 Dim strxml As String = sr.ReadToEnd.Replace("'", "''")
+                sr.Close()
                 Dim strsql As String
                 If Con.GetValueFromTbl("Select count(*) from med_grid_layout where mgl_mst_pk=" & MStPk, True, Nothing, 30) > 0 Then
                     strsql = "update med_grid_layout set mgl_value ='" & strxml & "' where mgl_mst_pk=" & MStPk & " "
@@ -296,7 +297,6 @@ Module modcommon
                     strsql = "insert into med_grid_layout(mgl_mst_pk,mgl_value) values(" & MStPk & ",'" & strxml & "')"
                 End If
                 Con.ExecuteQry(strsql, True, Nothing, 30000)
-                sr.Close()
             End If
             System.IO.File.Delete(strpath & "\" & fname)
         Catch ex As Exception
@@ -330,7 +330,8 @@ Module modcommon
 
             myConnString = System.Environment.GetCommandLineArgs
 
-            If myConnString.Length = 0 Then
+            ' The first entry is the program itself, then the 11 arguments.
+            If myConnString.Length < 12 Then
                 MsgBox("Can't Start. Please check arguments!", MsgBoxStyle.Critical)
                 End
             End If
@@ -348,6 +349,7 @@ Module modcommon
         Catch ex As Exception
             MsgBox("Argument Missing")
             ErrorHandler.WriteErrorLog(ex.Message, True, "modCommon", "getConnString", False, "")
+            End
         End Try
     End Sub
 

@@ -336,6 +336,23 @@ Public Class ItemHistoryTests
                End Sub)
     End Sub
 
+    ' A matrix EAN gives each of its categories; an item of another company is not found by its alias.
+    <Fact>
+    Public Sub BarcodeScanGivesTheMatrixCategoriesAndKeepsToTheCompany()
+        Ui.Run(Sub()
+                   StartTests.StartAs(-2)
+                   Dim h = Barcode_Scanning("8902000001201", "1")
+                   Assert.Equal("MATEAN 101 201 301", String.Join(" ", h("Type"), h("C1"), h("C2"), h("C3")))
+                   Con.ExecuteQry("update med_item_hdr set mih_compid = 2 where mih_item_code = 130")
+                   Try
+                       Assert.Equal(0, Barcode_Scanning("RS", "1").Count)
+                       Assert.Equal("130", CStr(Barcode_Scanning("RS", "2")("CODE")))
+                   Finally
+                       Con.ExecuteQry("update med_item_hdr set mih_compid = 1 where mih_item_code = 130")
+                   End Try
+               End Sub)
+    End Sub
+
     ' ---------------------------------------------------------------- 4. dates
 
     <Fact>
@@ -512,6 +529,28 @@ Public Class ItemHistoryTests
                    lov.ShowLov(Items & " and 1 = 0", New Form, "Products List")
                    Assert.Contains("No records found" & Space(20), Ui.Seen)
                    Assert.True(String.IsNullOrEmpty(lov.res))
+               End Sub)
+    End Sub
+
+    ' With a hidden column ahead of the listed ones, the filter takes the column chosen in the list.
+    <Fact>
+    Public Sub LovFiltersOnTheChosenColumnPastAHiddenOne()
+        Ui.Run(Sub()
+                   StartTests.StartAs(-2)
+                   Dim seen As String = Nothing
+                   OnLov(Sub(l)
+                             Dim box = l.Controls("TxtFilter")
+                             Press(box, Keys.ControlKey Or Keys.Control)
+                             Dim cols = l.Controls.OfType(Of CheckedListBox)().First()
+                             Press(cols, Keys.Down) : Press(cols, Keys.Enter)
+                             Type(box, "W")
+                             seen = box.Text & " " & String.Join(",", LovGrid(l).Rows.GetFilteredInNonGroupByRows().Select(Function(r) r.Cells("Code").Text))
+                             Press(box, Keys.Escape)
+                         End Sub)
+                   Dim lov As New ClsLOV
+                   lov.ShowLov(Items.Replace("Select ", "Select mih_prodtype as Kind,"), New Form, "Products List", "Kind,mih_prodtype")
+                   Failed()
+                   Assert.Equal("W 106", seen)
                End Sub)
     End Sub
 End Class
