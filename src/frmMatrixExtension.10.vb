@@ -23,7 +23,7 @@ Partial Public Class frmMatrixExtension
                 GrdHead.Focus()
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Matrix Extension")
         End Try
     End Sub
     Private Sub frmMatrixExtension_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing

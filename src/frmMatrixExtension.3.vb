@@ -473,10 +473,11 @@ Partial Public Class frmMatrixExtension
                                 ' aname. That is one character when the aname is shorter than 15
                                 ' characters, and two otherwise, so this relies on the aname
                                 ' ending in its number.
+                                ' A null code is matched as 0, the value its row keeps below.
                                 If dt_cat.Rows(i - 1)(0).ToString.Length < 15 Then
-                                    filtercat = filtercat & " cat" & dt_cat.Rows(i - 1)(0).ToString.Substring(dt_cat.Rows(i - 1)(0).ToString.Length - 1, 1) & "= " & rCategory(cat_count)
+                                    filtercat = filtercat & " cat" & dt_cat.Rows(i - 1)(0).ToString.Substring(dt_cat.Rows(i - 1)(0).ToString.Length - 1, 1) & "= " & IIf(IsDBNull(rCategory(cat_count)), 0, rCategory(cat_count))
                                 Else
-                                    filtercat = filtercat & " cat" & dt_cat.Rows(i - 1)(0).ToString.Substring(dt_cat.Rows(i - 1)(0).ToString.Length - 2, 2) & "= " & rCategory(cat_count)
+                                    filtercat = filtercat & " cat" & dt_cat.Rows(i - 1)(0).ToString.Substring(dt_cat.Rows(i - 1)(0).ToString.Length - 2, 2) & "= " & IIf(IsDBNull(rCategory(cat_count)), 0, rCategory(cat_count))
                                 End If
                             End If
 
@@ -494,8 +495,9 @@ Partial Public Class frmMatrixExtension
                                 j = 17
                                 For k = 1 To dt_cat.Rows.Count
                                     ' Code "catK" is written to the Cat column of position k, for
-                                    ' example k = 3 goes to index 23 (Cat3).
-                                    dr.Item(j + k + 1) = rCategory("cat" & k)
+                                    ' example k = 3 goes to index 23 (Cat3). A null code keeps the
+                                    ' default 0.
+                                    If IsDBNull(rCategory("cat" & k)) = False Then dr.Item(j + k + 1) = rCategory("cat" & k)
                                     j = j + 1
                                 Next
 
@@ -512,8 +514,8 @@ Partial Public Class frmMatrixExtension
                             For k = 1 To dt_cat.Rows.Count
                                 If IsDBNull(rCategory("cat" & k)) = False Then
                                     dr.Item(j + k + 1) = rCategory("cat" & k)
-                                    j = j + 1
                                 End If
+                                j = j + 1
                             Next
                             dr.Item(dcEdited) = 0
                             dr.Item(dcIsNewRow) = 1

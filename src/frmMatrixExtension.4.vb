@@ -154,6 +154,7 @@ Partial Public Class frmMatrixExtension
             ' The dialog blocks here until a key handler closes it. The focus logic below then
             ' sees whatever LoadMatrix produced.
             ModWndw.ShowDialog()
+            ModWndw.Dispose()
 
             ' A DBNull name reads as empty, so focus goes back to the header grid.
             If grdmatrix.Rows.Count > 0 AndAlso grdmatrix.Rows(0).Cells("Name").Value.ToString <> "" Then

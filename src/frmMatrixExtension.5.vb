@@ -33,8 +33,8 @@ Partial Public Class frmMatrixExtension
                         End If
                     Next
 
-                    ' If nothing is ticked, Enter takes the highlighted row as the only choice.
-                    If CatCom(lastIndex).Count = 0 Then
+                    ' If nothing is ticked, Enter takes the highlighted data row as the only choice.
+                    If CatCom(lastIndex).Count = 0 AndAlso grd.ActiveRow IsNot Nothing AndAlso grd.ActiveRow IsNot grd.Rows.FilterRow Then
                         CatCom(lastIndex).Add(grd.ActiveRow.Cells(1).Value, grd.ActiveRow.Cells(2).Value)
                     End If
                 End If
@@ -213,8 +213,8 @@ Partial Public Class frmMatrixExtension
 
     ''' <summary>
     ''' Compares the new value with the Tag captured in BeforeCellUpdate. Edited becomes 1 on a
-    ''' change and goes back to 0 when the value returns to what it was. DBNull counts as 0 for
-    ''' Int32 and Double columns, so clearing a 0 is not an edit.
+    ''' change and goes back to 0 when every changed cell of the row is back to what it was. DBNull
+    ''' counts as 0 for Int32 and Double columns, so clearing a 0 is not an edit.
     ''' </summary>
     Private Sub GrdMatrix_AfterCellUpdate(ByVal sender As System.Object, ByVal e As Infragistics.Win.UltraWinGrid.CellEventArgs) Handles GrdMatrix.AfterCellUpdate
         ' The Edited and IsDeleted columns are skipped, so setting Edited here is not itself seen
@@ -233,6 +233,10 @@ Partial Public Class frmMatrixExtension
         If e.Cell.Tag <> value Then
             e.Cell.Row.Cells("Edited").SetValue(1, False)
         ElseIf e.Cell.Tag = value And e.Cell.Row.Cells("Edited").Value = 1 Then
+            ' Edited stays 1 while another cell of the row still differs from its Tag.
+            For Each c As UltraWinGrid.UltraGridCell In e.Cell.Row.Cells
+                If c.Tag IsNot Nothing AndAlso c.Tag <> IIf(IsDBNull(c.Value), IIf(TypeOf c.Tag Is String, "", 0), c.Value) Then Exit Sub
+            Next
             e.Cell.Row.Cells("Edited").SetValue(0, False)
         End If
     End Sub
@@ -290,9 +294,8 @@ Partial Public Class frmMatrixExtension
             End If
         End If
 
-        ' The Tag is captured only while the row is not yet Edited, so it keeps the value from
-        ' before the first change.
-        If e.Cell.Row.Cells("Edited").Value = 0 Then
+        ' The Tag is captured at the cell's first change, so it keeps the value from before it.
+        If e.Cell.Tag Is Nothing Then
             If e.Cell.Column.DataType Is GetType(System.Int32) Or e.Cell.Column.DataType Is GetType(System.Double) Then
                 e.Cell.Tag = IIf(IsDBNull(e.Cell.OriginalValue), 0, e.Cell.OriginalValue)
             Else
@@ -310,7 +313,7 @@ Partial Public Class frmMatrixExtension
             End If
             If GrdMatrix.ActiveCell.Column.Index = 17 Then
                 Dim opnDlg As New OpenFileDialog
-                opnDlg.InitialDirectory = "desktop"
+                opnDlg.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
                 opnDlg.Filter = "Image Files(*.BMP;*.JPG;*.GIF)|*.BMP;*.JPG;*.GIF"
                 opnDlg.FilterIndex = 2
                 opnDlg.RestoreDirectory = True

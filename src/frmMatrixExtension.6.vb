@@ -177,6 +177,8 @@ Partial Public Class frmMatrixExtension
                     GrdMatrix.BeginUpdate()
                     IsPasting = True
                     For i As Integer = 0 To GrdMatrix.Selected.Cells.Count - 1
+                        ' Only the cells of the copied column take the value.
+                        If GrdMatrix.Selected.Cells(i).Column.Index <> lastcolindx Then Continue For
                         If IsNumeric(PasteVlaue) Then
                             GrdMatrix.Selected.Cells(i).Value = Val(PasteVlaue)
                         ElseIf IsDate(PasteVlaue) Then
@@ -318,7 +320,7 @@ Partial Public Class frmMatrixExtension
             End If
 
             ' Typing into Disc Value is blocked until a Disc Type has been chosen.
-            If targetCell.Column.Key = "Disc Value" And targetCell.Row.Cells("Disc Type").Value = "" Then
+            If targetCell.Column.Key = "Disc Value" AndAlso targetCell.Row.Cells("Disc Type").Text = "" Then
                 e.Handled = True
                 MsgBox("Select Discount type and then enter value")
             ElseIf targetCell IsNot Nothing AndAlso _

@@ -108,7 +108,11 @@ Partial Public Class frmMatrixExtension
                     If EanCodeNeeded.ToString <> "" Then
                         dt = Con.GetDataTable("select " & mainCol & " as [EAN Code]," & refCol & " as [Item Code],'" & transName & "' as [Duplicated In] from " & tblName & " where " & mainCol & " in (" & EanCodeNeeded.ToString & ") " & IIf(tblName.ToUpper = "MED_MATRIX_EANCODE", " and mme_selling_rate<>0 ", "") & " group by " & mainCol & "," & refCol & "", Nothing)
                         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-                            If Not dt.Rows(0)("Item Code") = GrdMatrix.Rows(0).Cells("code").Value Then
+                            ' Only the rows of other items are duplicates.
+                            For Each own As DataRow In dt.Select("[Item Code] = " & GrdMatrix.Rows(0).Cells("code").Value)
+                                dt.Rows.Remove(own)
+                            Next
+                            If dt.Rows.Count > 0 Then
                                 If dtOtherPharmacy Is Nothing Then dtOtherPharmacy = dt.Clone()
                                 dtOtherPharmacy.Merge(dt)
                             End If
@@ -201,25 +205,6 @@ Partial Public Class frmMatrixExtension
                             & EscapeSqlText(r("Reorder Min Qty")) & "','" & EscapeSqlText(r("Reorder Max Qty")) & "', " & "'" & EscapeSqlText(r("Reorder Min Days")) & "','" & EscapeSqlText(r("Reorder Max Days")) & "', " & "'" _
                             & EscapeSqlText(r("Reorder Min Value")) & "','" & EscapeSqlText(r("Reorder Max Value")) & "', " & "'" & Val(DiscType) _
                             & "','" & EscapeSqlText(r("Disc Value")) & "','" & EscapeSqlText(r("Ean code")) & "'," & "'" & EscapeSqlText(r("Image Path")) & "','" & EscapeSqlText(r("HSN code")) & "'," & Val(IIf(r("Applies Online") = "Yes", 1, 0)) & "," & Val(IIf(r("Active Status") = "Yes", 1, 0)) & ", getdate())"
-                        If r("Ean code").ToString <> "" Then
-                            If Con.GetValueFromTbl("Select count(mme_eancode) from med_matrix_eancode where mme_eancode = '" & EscapeSqlText(r("Ean code")) & "'", False, TransactionObj, 30) = 0 Then
-                                strMmeCode = "Delete from med_matrix_eancode where MME_ITEM_CODE = " & r("Code")
-                                strMmeCode = strMmeCode & " and MME_CAT1 = " & r("Cat1") & " and MME_CAT2 = " & r("Cat2") & " and MME_CAT3 = " & r("Cat3") & " " _
-                                    & "and MME_CAT4 = " & r("Cat4") & " and MME_CAT5 = " & r("Cat5") & " " _
-                                    & "and MME_CAT6 = " & r("Cat6") & " and MME_CAT7 = " & r("Cat7") & " " _
-                                    & "and MME_CAT8 = " & r("Cat8") & " and MME_CAT9 = " & r("Cat9") & " " _
-                                    & "and MME_CAT10 = " & r("Cat10") & " and MME_SELLING_RATE=0"
-                                Con.ExecuteQry(strMmeCode, False, TransactionObj, 30000)
-                                strMmeCode = "Insert into med_matrix_eancode(MME_ITEM_CODE,MME_CAT1,MME_CAT2,MME_CAT3,MME_CAT4,MME_CAT5," _
-                                    & " MME_CAT6,MME_CAT7,MME_CAT8,MME_CAT9,MME_CAT10, MME_EANCODE,MME_SELLING_RATE,TS) " _
-                                    & " Values(" & r("Code") & "," _
-                                    & r("Cat1") & ", " & "" & r("Cat2") & "," & r("Cat3") & ", " _
-                                    & "" & r("Cat4") & "," & r("Cat5") & ", " & "" & r("Cat6") & "," _
-                                    & r("Cat7") & ", " & "" & r("Cat8") & "," & r("Cat9") & ", " _
-                                    & "" & r("Cat10") & ",'" & EscapeSqlText(r("Ean code")) & "',0,getdate())"
-                                Con.ExecuteQry(strMmeCode, False, TransactionObj, 30000)
-                            End If
-                        End If
                     Else
                         sql = "Update med_matrix_extn set MME_RACK = '" & EscapeSqlText(r("Rack")) & "', " _
                             & "MME_SHELF = '" & EscapeSqlText(r("Shelf")) & "',MME_BOX = '" & EscapeSqlText(r("Box")) & "', " _
@@ -252,14 +237,37 @@ Partial Public Class frmMatrixExtension
                         End If
                         Con.ExecuteQry(strMmeCode, False, TransactionObj, 30000)
                     End If
+                    ' An EAN code not yet in Matrix Vs Eancode gets its row there, for a new row and for a
+                    ' stored row given its first code alike.
+                    If r("Ean code").ToString <> "" Then
+                        If Con.GetValueFromTbl("Select count(mme_eancode) from med_matrix_eancode where mme_eancode = '" & EscapeSqlText(r("Ean code")) & "'", False, TransactionObj, 30) = 0 Then
+                            strMmeCode = "Delete from med_matrix_eancode where MME_ITEM_CODE = " & r("Code")
+                            strMmeCode = strMmeCode & " and MME_CAT1 = " & r("Cat1") & " and MME_CAT2 = " & r("Cat2") & " and MME_CAT3 = " & r("Cat3") & " " _
+                                & "and MME_CAT4 = " & r("Cat4") & " and MME_CAT5 = " & r("Cat5") & " " _
+                                & "and MME_CAT6 = " & r("Cat6") & " and MME_CAT7 = " & r("Cat7") & " " _
+                                & "and MME_CAT8 = " & r("Cat8") & " and MME_CAT9 = " & r("Cat9") & " " _
+                                & "and MME_CAT10 = " & r("Cat10") & " and MME_SELLING_RATE=0"
+                            Con.ExecuteQry(strMmeCode, False, TransactionObj, 30000)
+                            strMmeCode = "Insert into med_matrix_eancode(MME_ITEM_CODE,MME_CAT1,MME_CAT2,MME_CAT3,MME_CAT4,MME_CAT5," _
+                                & " MME_CAT6,MME_CAT7,MME_CAT8,MME_CAT9,MME_CAT10, MME_EANCODE,MME_SELLING_RATE,TS) " _
+                                & " Values(" & r("Code") & "," _
+                                & r("Cat1") & ", " & "" & r("Cat2") & "," & r("Cat3") & ", " _
+                                & "" & r("Cat4") & "," & r("Cat5") & ", " & "" & r("Cat6") & "," _
+                                & r("Cat7") & ", " & "" & r("Cat8") & "," & r("Cat9") & ", " _
+                                & "" & r("Cat10") & ",'" & EscapeSqlText(r("Ean code")) & "',0,getdate())"
+                            Con.ExecuteQry(strMmeCode, False, TransactionObj, 30000)
+                        End If
+                    End If
                     Con.ExecuteQry(sql, False, TransactionObj, 30000)
                 End If
             Next
-            If Not TransactionObj Is Nothing Then Con.CommitTransaction(TransactionObj)
-            MsgBox("Details saved" & Space(25), MsgBoxStyle.Information, "Matrix Extension")
-            If Con.GetValueFromTbl("select count(uid) as ID from sysobjects where type = 'U' and name ='nt_ver_update'", True, Nothing, 30) > 0 Then
-                If Con.GetValueFromTbl("select count(VER) as Id from nt_ver_update", True, Nothing, 30) > 0 Then Con.ExecuteQry("INSERT INTO MED_NOTIFY_TRANS (MNT_NAME,MNT_VALUE,MNT_STATUS) VALUES ('MATRIXEXTN',0,'P')", False, TransactionObj, 30000)
+            If Con.GetValueFromTbl("select count(uid) as ID from sysobjects where type = 'U' and name ='nt_ver_update'", False, TransactionObj, 30) > 0 Then
+                If Con.GetValueFromTbl("select count(VER) as Id from nt_ver_update", False, TransactionObj, 30) > 0 Then Con.ExecuteQry("INSERT INTO MED_NOTIFY_TRANS (MNT_NAME,MNT_VALUE,MNT_STATUS) VALUES ('MATRIXEXTN',0,'P')", False, TransactionObj, 30000)
             End If
+            If Not TransactionObj Is Nothing Then Con.CommitTransaction(TransactionObj)
+            ' Committed: the Catch below has nothing left to roll back.
+            TransactionObj = Nothing
+            MsgBox("Details saved" & Space(25), MsgBoxStyle.Information, "Matrix Extension")
             columnHeader()
             GrdHead.ActiveRow = GrdHead.Rows(1)
             GrdHead.ActiveCell = GrdHead.Rows(1).Cells(1)

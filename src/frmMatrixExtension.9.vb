@@ -239,7 +239,8 @@ Partial Public Class frmMatrixExtension
                         Loop
                         Dim dr As DataRow()
                         Dim code As String
-                        dr = dtExist.Select(sqlFilter)
+                        ' Without the existence check dtExist has no columns, and every combination is new.
+                        dr = If(checkForExistence, dtExist.Select(sqlFilter), New DataRow() {})
 
                         ' Only the first saved row matching the item and every category code
                         ' supplies settings. A combination without one is flagged as new.
@@ -291,12 +292,12 @@ Partial Public Class frmMatrixExtension
 
                         End Try
                     Next
-                    ' The windows close only when at least one combination was produced.
-                    ModWndw.Close()
-                    ModWndw.Dispose()
-                    SubModWndw.Close()
-                    SubModWndw.Dispose()
                 End If
+                ' The windows close also when no combination was produced.
+                ModWndw.Close()
+                ModWndw.Dispose()
+                SubModWndw.Close()
+                SubModWndw.Dispose()
             Else
                 ModWndw.Close()
                 ModWndw.Dispose()
@@ -306,6 +307,8 @@ Partial Public Class frmMatrixExtension
         Catch ex As Exception
             MsgBox("Loading Failed : " & vbCrLf & ex.Message, MsgBoxStyle.Critical, "Matrix Extesion")
             WriteErrorLog(ex.Message, True, "frmMatrixExtension", "Loading Combinations", False, "")
+            ' Ok and Cancel may be hidden by now, so the picker closes.
+            ModWndw.Close()
 
         Finally
             Me.Cursor = Cursors.Default
