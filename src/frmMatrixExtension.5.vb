@@ -235,7 +235,7 @@ Partial Public Class frmMatrixExtension
         ElseIf e.Cell.Tag = value And e.Cell.Row.Cells("Edited").Value = 1 Then
             ' Edited stays 1 while another cell of the row still differs from its Tag.
             For Each c As UltraWinGrid.UltraGridCell In e.Cell.Row.Cells
-                If c.Tag IsNot Nothing AndAlso c.Tag <> IIf(IsDBNull(c.Value), IIf(TypeOf c.Tag Is String, "", 0), c.Value) Then Exit Sub
+                If c.Tag IsNot Nothing AndAlso c.Column.Key <> "Edited" AndAlso c.Tag <> IIf(IsDBNull(c.Value), IIf(TypeOf c.Tag Is String, "", 0), c.Value) Then Exit Sub
             Next
             e.Cell.Row.Cells("Edited").SetValue(0, False)
         End If

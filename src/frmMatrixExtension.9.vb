@@ -309,6 +309,7 @@ Partial Public Class frmMatrixExtension
             WriteErrorLog(ex.Message, True, "frmMatrixExtension", "Loading Combinations", False, "")
             ' Ok and Cancel may be hidden by now, so the picker closes.
             ModWndw.Close()
+            ModWndw.Dispose()
 
         Finally
             Me.Cursor = Cursors.Default

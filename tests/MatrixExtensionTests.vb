@@ -385,6 +385,144 @@ Public Class MatrixExtensionTests
                    Assert.Equal("B1", Scalar("SELECT MME_BOX FROM med_matrix_extn WHERE MME_ITEM_CODE = 121 AND MME_CAT2 = 202"))
                End Sub)
     End Sub
+    <Fact>
+    Public Sub ARowStaysEditedWhileAnotherOfItsCellsIsChanged()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   Type(f, Cell(f, 0, "Rack"), "R7")
+                   Type(f, Cell(f, 0, "Shelf"), "S7")
+                   Type(f, Cell(f, 0, "Rack"), "R1")
+                   Assert.Equal(1, Cell(f, 0, "Edited").Value)
+                   Type(f, Cell(f, 0, "Shelf"), "S1")
+                   Assert.Equal(0, Cell(f, 0, "Edited").Value)
+               End Sub)
+    End Sub
+
+    ' Ctrl+V on cells of two columns: only those of the copied column take the value.
+    <Fact>
+    Public Sub PasteOnASelectionKeepsToTheCopiedColumn()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   KeyOn(f, Cell(f, 0, "Rack"), Keys.Control Or Keys.C)
+                   f.GrdMatrix.ActiveCell = Cell(f, 3, "Rack")
+                   f.GrdMatrix.Selected.Cells.Clear()
+                   f.GrdMatrix.Selected.Cells.Add(Cell(f, 3, "Rack"))
+                   f.GrdMatrix.Selected.Cells.Add(Cell(f, 3, "Shelf"))
+                   Key(f.GrdMatrix, Keys.Control Or Keys.V)
+                   Assert.Equal("R1", Cell(f, 3, "Rack").Value)
+                   Assert.True(IsDBNull(Cell(f, 3, "Shelf").Value))
+               End Sub)
+    End Sub
+
+    ' Stock whose category code has no category row: the code counts as 0, in its own column.
+    <Fact>
+    Public Sub StockWithoutACategoryRowLoadsAsCodeZero()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   Con.ExecuteQry("INSERT INTO med_item_dtl (MID_ROW_ID, MID_ITEM_CODE, MID_BARCODEVALUE, MID_CAT1, MID_CAT2, MID_CAT3) VALUES (90001, 122, 'X1', 0, 0, 303), (90002, 120, 'X2', 101, 0, 301)", True, Nothing, 30)
+                   Try
+                       PickItem(f, "Hoodie", "No")
+                       Assert.Contains({0, 303}, f.GrdMatrix.Rows.Cast(Of UltraGridRow)().Select(Function(r) {CInt(r.Cells("Cat2").Value), CInt(r.Cells("Cat3").Value)}))
+                       Ui.Answers.Enqueue("Yes")
+                       PickItem(f, "Classic T-Shirt", "No")
+                       Assert.Empty(Ui.Seen.Where(Function(m) m.StartsWith("Loading Failed")))
+                       Assert.Contains({101, 0, 301}, f.GrdMatrix.Rows.Cast(Of UltraGridRow)().Select(Function(r) {CInt(r.Cells("Cat1").Value), CInt(r.Cells("Cat2").Value), CInt(r.Cells("Cat3").Value)}))
+                   Finally
+                       Con.ExecuteQry("DELETE FROM med_item_dtl WHERE MID_ROW_ID > 90000", True, Nothing, 30)
+                   End Try
+               End Sub)
+    End Sub
+
+    ' New combinations: the rows of the lists, each opened by Enter and closed by keys, then Ok;
+    ' whether the window has closed after Ok.
+    Private Shared Function PickCombinations(ByVal f As frmMatrixExtension, ByVal ParamArray lists As Action(Of UltraGrid)()) As Boolean
+        Dim closed As Boolean
+        OnWindow("Matrix Extension : New Combinations ",
+                 Sub(w)
+                     Dim g = GridOf(w)
+                     For i = 0 To lists.Length - 1
+                         If lists(i) Is Nothing Then Continue For
+                         Dim act = lists(i)
+                         OnWindow("Select Categories", Sub(l) act(GridOf(l)))
+                         g.ActiveCell = g.Rows(i).Cells(1)
+                         Key(g, Keys.Enter, False)
+                     Next
+                     Dim ok = w.Controls.Find("btnOk", True)(0)
+                     ok.Select()
+                     CType(ok, Button).PerformClick()
+                     closed = w.IsDisposed
+                     If Not closed Then w.Close()
+                 End Sub)
+        Key(f, Keys.F3)
+        Return closed
+    End Function
+
+    <Fact>
+    Public Sub EnterOnTheCategoryFilterRowChoosesNothing()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   ' Acme, highlighted; in the colours the filter row: every colour and size.
+                   Assert.True(PickCombinations(f, Sub(g) Key(g, Keys.Enter, False),
+                                                Sub(g)
+                                                    g.ActiveRow = g.Rows.FilterRow
+                                                    Key(g, Keys.Enter, False)
+                                                End Sub))
+                   Assert.Empty(Ui.Seen.Where(Function(m) m.StartsWith("Loading Failed")))
+                   Assert.Equal(9, f.GrdMatrix.Rows.Count)
+               End Sub)
+    End Sub
+
+    ' A brand allowed for the item but without its category row gives no combination.
+    <Fact>
+    Public Sub TheCombinationsWindowClosesWhenNoneIsBuilt()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   Con.ExecuteQry("INSERT INTO med_category_dtl_matrix (MCDM_ITEM_CODE, MCDM_CAT_ANAME, MCDM_CAT_CODE) VALUES (122, 'MIH_CATEGORY_1', 199)", True, Nothing, 30)
+                   Try
+                       PickItem(f, "Hoodie", "No")
+                       Assert.True(PickCombinations(f, Nothing, Sub(g) Key(g, Keys.Enter, False)))
+                       Assert.Equal(1, f.GrdMatrix.Rows.Count)
+                   Finally
+                       Con.ExecuteQry("DELETE FROM med_category_dtl_matrix WHERE MCDM_CAT_CODE = 199", True, Nothing, 30)
+                   End Try
+               End Sub)
+    End Sub
+
+    ' Edited EAN codes found in the item's own rows and in another item's: only the other one is listed.
+    <Fact>
+    Public Sub SaveListsOnlyOtherItemsEanCodes()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   Type(f, Cell(f, 0, "Rack"), "R7")
+                   Type(f, Cell(f, 3, "Ean code"), "8902000001211")
+                   Ui.Answers.Enqueue("No")
+                   Key(f, Keys.F6)
+                   Dim dup = Application.OpenForms.OfType(Of DuplicateEancode)().Single()
+                   Assert.Equal({"8902000001211 121 Matrix Extension"}, dup.UltraGrid1.Rows.Cast(Of UltraGridRow)().Select(Function(r) r.Cells(0).Value & " " & r.Cells(1).Value & " " & r.Cells(2).Value))
+               End Sub)
+    End Sub
+
+    ' A stored row given its first EAN code: the code gets its row in Matrix Vs Eancode.
+    <Fact>
+    Public Sub SaveAddsAStoredRowsFirstEanCodeToMatrixVsEancode()
+        Ui.Run(Sub()
+                   Dim f = Open()
+                   PickItem(f, "Classic T-Shirt", "No")
+                   Type(f, Cell(f, 2, "Ean code"), "8903000000022")
+                   Ui.Answers.Enqueue("Yes")
+                   Key(f, Keys.F6)
+                   Try
+                       Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM med_matrix_eancode WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 202 AND MME_CAT3 = 302 AND MME_EANCODE = '8903000000022'")))
+                   Finally
+                       Con.ExecuteQry("DELETE FROM med_matrix_eancode WHERE MME_EANCODE = '8903000000022'", True, Nothing, 30)
+                       Con.ExecuteQry("UPDATE med_matrix_extn SET MME_EANCODE = '' WHERE MME_ITEM_CODE = 120 AND MME_CAT2 = 202", True, Nothing, 30)
+                   End Try
+               End Sub)
+    End Sub
     ' Main's start guard, with two starts as run.sh makes them: on a copy of mono named TORREVAN, as
     ' Mono names another process after its runtime. Mono writes a process's stacks on SIGQUIT: the
     ' second start waits in the guard's message while the first one runs on.
