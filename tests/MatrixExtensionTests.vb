@@ -523,6 +523,7 @@ Public Class MatrixExtensionTests
                    End Try
                End Sub)
     End Sub
+
     ' Main's start guard, with two starts as run.sh makes them: on a copy of mono named TORREVAN, as
     ' Mono names another process after its runtime. Mono writes a process's stacks on SIGQUIT: the
     ' second start waits in the guard's message while the first one runs on.
