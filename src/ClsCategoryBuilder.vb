@@ -150,8 +150,8 @@ Public Class ClsCategoryBuilder
         With DirectCast(sender, UltraGrid)
             FormatGridLayout(DirectCast(sender, UltraGrid), False, True, False, True, False, False, False, True, True, False)
             ' Hidden columns still carry the values the Ok handler reads.
-            CType(sender, UltraGrid).DisplayLayout.Bands(0).Columns("CatAName").Hidden = True
-            CType(sender, UltraGrid).DisplayLayout.Bands(0).Columns("CatCode").Hidden = True
+            .DisplayLayout.Bands(0).Columns("CatAName").Hidden = True
+            .DisplayLayout.Bands(0).Columns("CatCode").Hidden = True
 
         End With
     End Sub

@@ -259,9 +259,6 @@ Public Class ClsLOV
     End Sub
 
     Private Sub Form_load(ByVal sender As Object, ByVal e As EventArgs)
-        ' sender is the field Frm, so this local refers to the same form.
-        Dim Frm As Form
-        Frm = CType(sender, Form)
         LblHdr.Location = New Point(0, 0)
         LblHdr.Width = Frm.Width
         ' The header, the filter box and the grid are stacked top to bottom at the form's width.
@@ -300,7 +297,7 @@ Public Class ClsLOV
             GrdMain.Rows.ColumnFilters(FilterColindex).ClearFilterConditions()
             ' Rows are kept whose value in the current filter column starts with the typed text.
             ' Swapping FilterColindex changes which column the box filters on.
-            GrdMain.Rows.ColumnFilters(FilterColindex).FilterConditions.Add(FilterComparisionOperator.StartsWith, CObj(TxtFilter.Text))
+            GrdMain.Rows.ColumnFilters(FilterColindex).FilterConditions.Add(FilterComparisionOperator.StartsWith, TxtFilter.Text)
             If (GrdMain.Rows.FilteredInRowCount > 0) Then
                 ' Activating the filter row makes Grd_AfterRowActivate show "0 of N" in the
                 ' header.
@@ -357,7 +354,7 @@ Public Class ClsLOV
             ' Space is first tried as part of the filter text. If some row still matches with the
             ' space added, the space is typed into the box; otherwise the filter is cleared and
             ' the active row is ticked or unticked.
-            GrdMain.Rows.ColumnFilters(FilterColindex).FilterConditions.Add(FilterComparisionOperator.StartsWith, CObj(TxtFilter.Text & " "))
+            GrdMain.Rows.ColumnFilters(FilterColindex).FilterConditions.Add(FilterComparisionOperator.StartsWith, TxtFilter.Text & " ")
             If (GrdMain.Rows.FilteredInRowCount > 0) Then
                 TxtFilter.Text = TxtFilter.Text & " "
                 GrdMain.ActiveRow = GrdMain.Rows.FilterRow
@@ -402,8 +399,6 @@ Public Class ClsLOV
         End If
     End Sub
     Public Sub Grd_keydown(ByVal sender As Object, ByVal e As KeyEventArgs)
-        Dim grd As UltraGrid
-        grd = CType(sender, UltraGrid)
         If e.KeyCode = Keys.Enter Then
             If GrdMain.ActiveRow IsNot Nothing Then
                 WriteResult(GrdMain.ActiveRow)

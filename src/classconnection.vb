@@ -184,11 +184,9 @@ Friend Class classConnection
 
     Friend Sub ExecuteStoredProcedure(ByVal Spname As String, ByVal param As Dictionary(Of String, String), ByRef output As Dictionary(Of String, String), Optional ByVal commandTimeout As Int32 = 1000000)
         Dim CmdSql As Object
-        Dim CmdStoredPrc1 As SqlClient.SqlCommand
-        Dim aStrings As List(Of String)
-        Dim errString As KeyValuePair(Of String, String)
+        Dim outputKeys As List(Of String)
+        Dim pair As KeyValuePair(Of String, String)
         Dim i As String
-        Dim resultDictionarye = output
         Try
             If SQLCONN.State = ConnectionState.Closed Then
                 SQLCONN.Open()
@@ -201,22 +199,21 @@ Friend Class classConnection
                 CmdSql.Connection = SQLCONN
             End If
 
-            CmdStoredPrc1 = New SqlClient.SqlCommand
             CmdSql.CommandType = Data.CommandType.StoredProcedure
             CmdSql.CommandText = Spname
             CmdSql.CommandTimeout = commandTimeout
 
             ' Every input parameter is declared Int, with its string value converted when the
             ' command runs.
-            For Each errString In param
-                CmdSql.Parameters.Add(errString.Key, Data.SqlDbType.Int).value = errString.Value
+            For Each pair In param
+                CmdSql.Parameters.Add(pair.Key, Data.SqlDbType.Int).value = pair.Value
             Next
 
             ' Output parameters are returned as NVarChar of up to 200 characters, made by the
             ' command itself so they suit either provider.
-            For Each errString In output
+            For Each pair In output
                 Dim sqlps As Object = CmdSql.CreateParameter()
-                sqlps.ParameterName = errString.Key
+                sqlps.ParameterName = pair.Key
                 sqlps.DbType = DbType.String
                 sqlps.Size = 200
                 sqlps.Direction = ParameterDirection.Output
@@ -226,16 +223,14 @@ Friend Class classConnection
 
             ' The keys are copied to a list first because writing into output while enumerating
             ' its own Keys would invalidate the enumerator.
-            aStrings = New List(Of String)(resultDictionarye.Keys)
-            For Each i In aStrings
+            outputKeys = New List(Of String)(output.Keys)
+            For Each i In outputKeys
                 output(i) = CmdSql.Parameters.Item(i).Value
             Next
 
         Catch SqlEx As SqlClient.SqlException
             WriteErrorLog(SqlEx.Message, True, "ModCommon", "ExecuteStoredProcedure", False, "")
-            ' resultDictionarye refers to the same dictionary as output, so these writes reach the
-            ' caller.
-            Dim collections = New List(Of String)(resultDictionarye.Keys)
+            Dim collections = New List(Of String)(output.Keys)
 
             ' On any failure every requested output key receives a message starting with "2##",
             ' which callers can test for instead of catching an exception.
@@ -244,7 +239,7 @@ Friend Class classConnection
             Next
         Catch ex As Exception
             WriteErrorLog(ex.Message, True, "ModCommon", "ExecuteStoredProcedure", False, "")
-            Dim collections = New List(Of String)(resultDictionarye.Keys)
+            Dim collections = New List(Of String)(output.Keys)
             For Each c In collections
                 output(c) = "2##Stored Procedure Execution Failed : " + Spname + ". Please check the datalayer error log."
             Next
@@ -256,7 +251,6 @@ Friend Class classConnection
     ''' caller must close the reader.
     ''' </summary>
     Friend Function GetDatareader(ByVal strQry As String, Optional trans As Object = Nothing) As Data.OleDb.OleDbDataReader
-        Dim da As Object = Nothing
         Dim cmd As Object
         Dim dsn As Data.OleDb.OleDbDataReader
 

@@ -9,7 +9,7 @@ Module modApplicationPropertyInit_dotNet
     Public objAP
     ''' <summary>
     ''' Drops the last five characters of the base directory, so "C:\Prod\Bin\" becomes "C:\Prod".
-    ''' Files are then read from the parent of a four-letter folder. A base directory shorter than
+    ''' Files are then read from the parent of a three-letter folder. A base directory shorter than
     ''' five characters throws when the module is first used.
     ''' </summary>
     Private prodpath As String = AppDomain.CurrentDomain.BaseDirectory.Substring(0, (AppDomain.CurrentDomain.BaseDirectory.Length - 5))
@@ -58,8 +58,7 @@ Module modApplicationPropertyInit_dotNet
     End Sub
 
     Public Function GetPrdName_AppProperty() As String
-        Dim strprodPath As String = readIniValue(prodpath & "\localdata.ini", "LOCAL", "ProductName")
-        Return strprodPath
+        Return readIniValue(prodpath & "\localdata.ini", "LOCAL", "ProductName")
     End Function
 
     Private Declare Auto Function GetPrivateProfileString _
@@ -77,16 +76,16 @@ Module modApplicationPropertyInit_dotNet
     ''' </summary>
     Private Function readIniValue(ByVal iniPath As String, ByVal section As String, ByVal key As String) As String
         'Declare variables.
-        Dim sbTemp As StringBuilder
         'Variable for outputted value.
-        Dim intTemp As Integer
+        Dim sbTemp As StringBuilder
         'Variable for string length.
-        sbTemp = New StringBuilder()
+        Dim intTemp As Integer
         'Create instance of variable.
-        sbTemp.Append(Space(255))
+        sbTemp = New StringBuilder()
         'Create 255-character string for value.
-        intTemp = sbTemp.Capacity
+        sbTemp.Append(Space(255))
         'Set size variable to capacity of string.
+        intTemp = sbTemp.Capacity
         If key.ToUpper() = "PASSWORD" Then key = "pwassword"
         'Obtain value with Win32 function.
         Dim def As String = ""

@@ -310,11 +310,11 @@ Module modcommon
             Try
                 Dim strpath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
                 strpath = strpath.Replace("file:\", "")
-                Dim docsize As String = Con.GetValueFromTbl("Select mgl_value from med_grid_layout where mgl_mst_pk=" & MStPk, True, Nothing, 30)
-                If docsize <> "" Then
+                Dim strxml As String = Con.GetValueFromTbl("Select mgl_value from med_grid_layout where mgl_mst_pk=" & MStPk, True, Nothing, 30)
+                If strxml <> "" Then
                     Dim settingsxml As New System.Xml.XmlDocument
                     settingsxml.XmlResolver = Nothing
-                    settingsxml.LoadXml(docsize)
+                    settingsxml.LoadXml(strxml)
                     settingsxml.Save(strpath & "\Layout")
                     Grid.DisplayLayout.LoadFromXml(strpath & "\Layout", Infragistics.Win.UltraWinGrid.PropertyCategories.All)
                 End If
@@ -326,26 +326,26 @@ Module modcommon
     End Sub
     Public Sub SetVariables()
         Try
-            Dim myConnString() As String
+            Dim cmdArgs() As String
 
-            myConnString = System.Environment.GetCommandLineArgs
+            cmdArgs = System.Environment.GetCommandLineArgs
 
             ' The first entry is the program itself, then the 11 arguments.
-            If myConnString.Length < 12 Then
+            If cmdArgs.Length < 12 Then
                 MsgBox("Can't Start. Please check arguments!", MsgBoxStyle.Critical)
                 End
             End If
-            DBName = myConnString(1).Trim
-            MStPk = myConnString(2).Trim
-            VertID = myConnString(3).Trim
-            EditionShortName = myConnString(4).Trim
-            ProdName = myConnString(5).Trim
-            EmpID = myConnString(6).Trim
-            COMPID = myConnString(7).Trim
-            DIVIID = myConnString(8).Trim
-            LOCAID = myConnString(9).Trim
-            IsItServiceUser = myConnString(10).Trim
-            IsGSTupdateTemplate = myConnString(11).Trim
+            DBName = cmdArgs(1).Trim
+            MStPk = cmdArgs(2).Trim
+            VertID = cmdArgs(3).Trim
+            EditionShortName = cmdArgs(4).Trim
+            ProdName = cmdArgs(5).Trim
+            EmpID = cmdArgs(6).Trim
+            COMPID = cmdArgs(7).Trim
+            DIVIID = cmdArgs(8).Trim
+            LOCAID = cmdArgs(9).Trim
+            IsItServiceUser = cmdArgs(10).Trim
+            IsGSTupdateTemplate = cmdArgs(11).Trim
         Catch ex As Exception
             MsgBox("Argument Missing")
             ErrorHandler.WriteErrorLog(ex.Message, True, "modCommon", "getConnString", False, "")
