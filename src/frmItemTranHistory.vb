@@ -10,8 +10,8 @@ Public Class frmItemTranHistory
     Private Sub frmItemTranHistory_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Static, so the setup runs only on the first activation. It is set in Finally, so a
         ' failed setup is not retried on later activations.
-        Static SerFlag As Boolean
-        If Not SerFlag Then
+        Static setupDone As Boolean
+        If Not setupDone Then
             Try
                 DateEditor.FormatString = "dd/MM/yyyy"
                 DateEditor.MaskInput = "dd/mm/yyyy"
@@ -41,7 +41,7 @@ Public Class frmItemTranHistory
                 MsgBox(ex.Message, MsgBoxStyle.Critical, "Item transaction history")
                 Me.Close()
             Finally
-                SerFlag = True
+                setupDone = True
             End Try
         End If
     End Sub
@@ -89,7 +89,6 @@ Public Class frmItemTranHistory
     End Sub
     Private Sub GrdHdr_AfterCellActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles GrdHdr.AfterCellActivate
         Dim Grd As UltraGrid = CType(sender, UltraGrid)
-        Dim CelSel As UltraGridCell = Grd.ActiveCell
         If Grd.Rows.Count > 0 Then
             If Not Grd.ActiveCell Is Nothing And Grd.ActiveCell.Column.Key = "0" Then
                 Grd.PerformAction(UltraGridAction.AboveCell)
