@@ -37,9 +37,9 @@ Partial Public Class frmUpdate
             Dim ledmastercode As String = ""
             Dim rev_code_erp As String = ""
             Dim dist_type_code As String = ""
-            Dim loc_type As String = ""
+            Dim gstin As String = ""
             Dim pan_no As String = ""
-            Dim strxmlstring As String = ""
+            Dim aadhar_no As String = ""
             Dim GST_REGISTER_TYPE As Integer
             Dim Location_Type As String = ""
             Dim EXEMPTED_TYPE As String = ""
@@ -94,10 +94,8 @@ Partial Public Class frmUpdate
                     ledmastercode = ""
                     rev_code_erp = ""
                     dist_type_code = 1
-                    ' loc_type carries the GST number and strxmlstring carries the Aadhaar number.
-                    ' Both are passed on in those roles in the ledger call.
-                    loc_type = IIf(IsDBNull(dt_get_details.Rows(0).Item("MCM_GSTNO").ToString), "", Trim(dt_get_details.Rows(0).Item("MCM_GSTNO").ToString))
-                    strxmlstring = IIf(IsDBNull(dt_get_details.Rows(0).Item("MCM_AADHAR_NO").ToString), "", Trim(dt_get_details.Rows(0).Item("MCM_AADHAR_NO").ToString))
+                    gstin = IIf(IsDBNull(dt_get_details.Rows(0).Item("MCM_GSTNO").ToString), "", Trim(dt_get_details.Rows(0).Item("MCM_GSTNO").ToString))
+                    aadhar_no = IIf(IsDBNull(dt_get_details.Rows(0).Item("MCM_AADHAR_NO").ToString), "", Trim(dt_get_details.Rows(0).Item("MCM_AADHAR_NO").ToString))
                     If IsDBNull(dt_get_details.Rows(0).Item("MCM_REG_TYPE")) Then
                         GST_REGISTER_TYPE = 2
                     Else
@@ -167,8 +165,8 @@ Partial Public Class frmUpdate
                     stat = dt_get_details.Rows(0).Item("mdm_tag").ToString
                     led_type_code = Val(dt_get_details.Rows(0).Item("mdm_type_code").ToString)
                     place = dt_get_details.Rows(0).Item("MDM_PLACE").ToString
-                    loc_type = IIf(IsDBNull(dt_get_details.Rows(0).Item("MDM_GSTNO").ToString), "", Trim(dt_get_details.Rows(0).Item("MDM_GSTNO").ToString))
-                    strxmlstring = IIf(IsDBNull(dt_get_details.Rows(0).Item("MDM_AADHAR_NO").ToString), "", Trim(dt_get_details.Rows(0).Item("MDM_AADHAR_NO").ToString))
+                    gstin = IIf(IsDBNull(dt_get_details.Rows(0).Item("MDM_GSTNO").ToString), "", Trim(dt_get_details.Rows(0).Item("MDM_GSTNO").ToString))
+                    aadhar_no = IIf(IsDBNull(dt_get_details.Rows(0).Item("MDM_AADHAR_NO").ToString), "", Trim(dt_get_details.Rows(0).Item("MDM_AADHAR_NO").ToString))
                     Location_Type = IIf(IsDBNull(dt_get_details.Rows(0).Item("MDM_LOCATION").ToString), "", Trim(dt_get_details.Rows(0).Item("MDM_LOCATION").ToString))
                     If IsDBNull(dt_get_details.Rows(0).Item("MDM_STATE_CODE")) Then
                         Gst_state_code = 0
@@ -207,7 +205,7 @@ Partial Public Class frmUpdate
             ' The last argument is a "##"-separated list of key=value pairs. For example, with an
             ' empty Aadhaar number, location 0 and register type 2 it reads
             ' "AADHAR_NO=##sac_code=1##gst_Code=0##Location_Type=0##GST_REGISTER_TYPE=2".
-            accdll_returnval = AccountsDLL.ModifyLedger(compid, diviid, led_type_code, led_code, led_name, stat, rev_code_erp, 1, cust_addr1, cust_addr2, pincode, phone, credit_limit, credit_days, gst_no, cst_no, tin_no, pan_no, "Edit", credit_bal, area_code, cust_addr3, place, CStr(sman_code), ip_number, email, ledmastercode, 0, "", "", "", "", "", "", "N", "", 0, 0, 0, 0, "", "", "", "", "0", cust_id, "0", loc_type, Gst_state_code, Is_Tax, EXEMPTED_TYPE, "AADHAR_NO=" & strxmlstring & "##sac_code=" & 1 & "##gst_Code=0##Location_Type=" & Location_Type & "##GST_REGISTER_TYPE=" & GST_REGISTER_TYPE & "")
+            accdll_returnval = AccountsDLL.ModifyLedger(compid, diviid, led_type_code, led_code, led_name, stat, rev_code_erp, 1, cust_addr1, cust_addr2, pincode, phone, credit_limit, credit_days, gst_no, cst_no, tin_no, pan_no, "Edit", credit_bal, area_code, cust_addr3, place, CStr(sman_code), ip_number, email, ledmastercode, 0, "", "", "", "", "", "", "N", "", 0, 0, 0, 0, "", "", "", "", "0", cust_id, "0", gstin, Gst_state_code, Is_Tax, EXEMPTED_TYPE, "AADHAR_NO=" & aadhar_no & "##sac_code=" & 1 & "##gst_Code=0##Location_Type=" & Location_Type & "##GST_REGISTER_TYPE=" & GST_REGISTER_TYPE & "")
             ' The check ignores case. Any other reply, including an empty one, counts as failure
             ' and is kept as the error text.
             If Not "OK" = UCase(accdll_returnval) Then
@@ -232,9 +230,8 @@ Partial Public Class frmUpdate
     ''' </summary>
     Private Sub saveui_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnsaveui.Click
 
-        Dim ini As Integer
-        Dim j As Integer = 0
-        Dim cols As String
+        Dim colIdx As Integer
+        Dim colKey As String
         Dim pk As Integer
         Dim width As Integer
         Dim pos As Integer
@@ -242,21 +239,21 @@ Partial Public Class frmUpdate
         ' The old rows are deleted first, so saving again replaces the layout instead of adding
         ' duplicate rows.
         Con.ExecuteQry("delete  from custom_master_bulk_update_layout where cmbul_mst_fk=" & MStPk, False, TransactionObj, 30000)
-        For ini = 0 To grdData.DisplayLayout.Bands(0).Columns.Count - 1
-            width = grdData.DisplayLayout.Bands(0).Columns(ini).Width
-            pos = grdData.DisplayLayout.Bands(0).Columns(ini).Header.VisiblePosition
-            show = grdData.DisplayLayout.Bands(0).Columns(ini).IsVisibleInLayout
+        For colIdx = 0 To grdData.DisplayLayout.Bands(0).Columns.Count - 1
+            width = grdData.DisplayLayout.Bands(0).Columns(colIdx).Width
+            pos = grdData.DisplayLayout.Bands(0).Columns(colIdx).Header.VisiblePosition
+            show = grdData.DisplayLayout.Bands(0).Columns(colIdx).IsVisibleInLayout
             pk = 0
-            cols = grdData.DisplayLayout.Bands(0).Columns(ini).Key.ToString
+            colKey = grdData.DisplayLayout.Bands(0).Columns(colIdx).Key
             ' Columns missing from the map, or mapped to 0, are skipped and keep no saved layout.
-            If hshgetattpk.ContainsKey(cols) Then
-                pk = hshgetattpk(cols)
+            If hshgetattpk.ContainsKey(colKey) Then
+                pk = hshgetattpk(colKey)
             End If
             If pk <> 0 Then
                 ' cmbul_is_hide stores the inverse of visibility: 0 for a visible column and 1 for
                 ' a hidden one. Single quotes in the column key are doubled so they stay inside
                 ' the SQL literal.
-                Con.ExecuteQry("insert into custom_master_bulk_update_layout(cmbul_mst_fk,cmbul_att_fk,cmbul_is_hide,cmbul_width,cmbul_order,cmbul_colname) values(" & MStPk & "," & pk & "," & IIf(show, 0, 1) & "," & width & "," & pos & ",'" & Replace(cols, "'", "''") & "')", False, TransactionObj, 30000)
+                Con.ExecuteQry("insert into custom_master_bulk_update_layout(cmbul_mst_fk,cmbul_att_fk,cmbul_is_hide,cmbul_width,cmbul_order,cmbul_colname) values(" & MStPk & "," & pk & "," & IIf(show, 0, 1) & "," & width & "," & pos & ",'" & Replace(colKey, "'", "''") & "')", False, TransactionObj, 30000)
             End If
 
         Next

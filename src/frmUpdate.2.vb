@@ -10,12 +10,12 @@ Partial Public Class frmUpdate
     ''' fails.
     ''' </summary>
     Public Function IsValidMobileNumber(ByVal strPhoneNumber As String) As Boolean
-        Dim ATpattern As String = "^\(?([0-9]{3})\)?[-. ]?([0-9]{3})[-. ]?([0-9]{2,9})$"
+        Dim mobilePattern As String = "^\(?([0-9]{3})\)?[-. ]?([0-9]{3})[-. ]?([0-9]{2,9})$"
 
         If strPhoneNumber Is Nothing Then
             Return False
         Else
-            Return System.Text.RegularExpressions.Regex.IsMatch(strPhoneNumber, ATpattern)
+            Return System.Text.RegularExpressions.Regex.IsMatch(strPhoneNumber, mobilePattern)
         End If
 
     End Function
@@ -25,9 +25,9 @@ Partial Public Class frmUpdate
         End If
         ' Activated fires every time the form regains focus, so this flag makes the load run once
         ' per form instance.
-        Static c As Boolean
-        If c = False Then
-            c = True
+        Static loadStarted As Boolean
+        If loadStarted = False Then
+            loadStarted = True
             ProgBar.Visible = False
             If VertID = 44 And MStPk = 1 And ProdName = "RPOS7" Then
                 frmAP.ShowDialog()
@@ -35,8 +35,8 @@ Partial Public Class frmUpdate
             Try
                 ' OBJECT_ID returns NULL when the temp table does not exist on this connection, so
                 ' the audit user row is created only once per session.
-                Dim count = Con.GetValueFromTbl("select OBJECT_ID('tempdb..#med_audit_user')", False, Nothing, 30)
-                If count Is Nothing Then
+                Dim tempTableId = Con.GetValueFromTbl("select OBJECT_ID('tempdb..#med_audit_user')", False, Nothing, 30)
+                If tempTableId Is Nothing Then
                     username = Con.GetValueFromTbl("Select REM_EMP_USERID from Rsm_Employee_Master where REM_EMP_ID = " & EmpID, False, Nothing, 30)
                     Con.ExecuteQry("create table #med_audit_user (mau_user_name varchar(30),mau_machine_name varchar(50),mau_id bigint)", False, Nothing, 30000)
                     Con.ExecuteQry("insert into #med_audit_user (mau_user_name,mau_machine_name,mau_id) values ('" & Replace(username, "'", "''") & "','" & My.Computer.Name & "',0)", True, Nothing, 30000)
@@ -45,7 +45,7 @@ Partial Public Class frmUpdate
             Catch ex As Exception
                 ' Set before End so nothing here runs again. End terminates the whole application,
                 ' not just this form.
-                c = True
+                loadStarted = True
                 EnableDisableControls()
                 btnexit.Enabled = True
                 lblloadmsg.Visible = False
@@ -88,7 +88,7 @@ Partial Public Class frmUpdate
                     ' snapshot of the loaded data.
                     dtdup = dtDtl.Copy
                 Else
-                    c = True
+                    loadStarted = True
                     EnableDisableControls()
                     btnexit.Enabled = True
                     MsgBox("Attributes not found" & Space(50), MsgBoxStyle.Critical, "MELLANIA Bulk Update")
@@ -101,7 +101,7 @@ Partial Public Class frmUpdate
                     ' Runs after the panel is made visible, so sizing uses the final layout.
                     frmUpdate_Resize(sender, e)
                 Else
-                    c = True
+                    loadStarted = True
                     EnableDisableControls()
                     btnexit.Enabled = True
                     lblloadmsg.Visible = False
@@ -134,7 +134,7 @@ Partial Public Class frmUpdate
                 End If
                 grdData.Focus()
             Catch ex As Exception
-                c = True
+                loadStarted = True
                 EnableDisableControls()
                 btnexit.Enabled = True
                 lblloadmsg.Visible = False
@@ -151,13 +151,12 @@ Partial Public Class frmUpdate
 
     End Sub
     Sub loadlayoutui()
-        Dim layuitable As New DataTable
-        layuitable = Con.GetDataTable("select * from custom_master_bulk_update_layout where cmbul_mst_fk=" & MStPk & "   order by cmbul_order", Nothing)
+        Dim layuitable As DataTable = Con.GetDataTable("select * from custom_master_bulk_update_layout where cmbul_mst_fk=" & MStPk & "   order by cmbul_order", Nothing)
         Try
             ' Rows are in cmbul_order. Field 5 is the column key, 3 the width, 2 the hidden flag
             ' and 4 the visible position.
             For l = 0 To layuitable.Rows().Count - 1
-                Dim fn As String = LTrim(RTrim(layuitable.Rows()(l)(5))).ToString()
+                Dim fn As String = LTrim(RTrim(layuitable.Rows()(l)(5)))
                 If grdData.DisplayLayout.Bands(0).Columns().Exists(fn) Then
                     grdData.DisplayLayout.Bands(0).Columns(fn).Width = CInt(layuitable.Rows()(l)(3))
                     ' Only 1 hides and 0 shows. Any other value leaves the column's current

@@ -9,19 +9,16 @@ Partial Public Class frmUpdate
         Dim ds As DataTable
         ' Tab style 1 orders the columns by COL_USERORDER. Any other value orders them by
         ' taborder, then attriborder.
-        Dim dtTabSty As String = Con.GetValueFromTbl("select tab_style from custom_master where mst_pk=" & MStPk, False, TransactionObj, 30)
+        Dim tabStyle As String = Con.GetValueFromTbl("select tab_style from custom_master where mst_pk=" & MStPk, False, TransactionObj, 30)
         ' Both lists start empty on every call. SelQry1 collects only the columns flagged for the
         ' GST template.
         SelQry = "" : SelQry1 = ""
-        Dim t As DataTable
-        Dim c1 As Boolean
-        Dim catList As String = ""
-        Dim categ As String = ""
+        Dim addsColumn As Boolean
+        Dim viewQry As String = ""
         Dim newCatname As String = ""
         ' Only enabled categories of the current vertical are loaded. A category column with no
         ' row here gets no grid column at all.
-        t = Con.GetDataTable("select MCH_CAT_ANAME,MCH_CAT_DISPLAY_NAME from med_category_hdr where mch_type_code=" & VertID & " and mch_cat_enabled='Y'", TransactionObj)
-        Dim catview As DataView = t.DefaultView
+        Dim catview As DataView = Con.GetDataTable("select MCH_CAT_ANAME,MCH_CAT_DISPLAY_NAME from med_category_hdr where mch_type_code=" & VertID & " and mch_cat_enabled='Y'", TransactionObj).DefaultView
         ' Only this branch filters on col_addin_query <> 0. The other branches take every
         ' attribute that passes the vertical and edition tests.
         If ProdName = "RPOS6" Then
@@ -29,10 +26,10 @@ Partial Public Class frmUpdate
         Else
             ' An empty string would make the numeric comparison below throw, so it is turned into
             ' "0" first.
-            If dtTabSty = "" Then
-                dtTabSty = "0"
+            If tabStyle = "" Then
+                tabStyle = "0"
             End If
-            If dtTabSty = 1 Then
+            If tabStyle = 1 Then
 
                 ds = Con.GetDataTable("select attriborder,Attrib_pk,Col_Name,Col_UniqID,ltrim(rtrim(Col_Caption)) as Col_Caption,Col_DisplayType,Col_Display_Pattern,COl_Datatype,Col_Length,Col_MaxVal,Col_AllowNull,Col_AllCaps,Col_Editable,Col_ListItems,Col_SQL, Col_NoDuplicates,COL_DONTALLOWSPLCHAR, Col_Isin_BulkCondition, Col_Isin_BulkUpdate,Col_LookUpSql,Col_ListID,Col_ListCol,Col_LockInEdit,Col_Defa,Col_Defa_ID,col_cant_hide,col_addin_viewquery,col_isin_bulkupdate,COL_HIDE_4_GSTUPDATE  from getMasterAttributes where Mst_pk= " & MStPk & " and vert_fk in (0," & VertID & ") and (CEL_IS_" & EditionShortName & " = 1 or CEL_DEPENDENT_MENUID in(select MEGD_MENU_ID from MED_MENU_GROUP_HDR inner join  MED_MENU_GROUP_dtl on megh_group_id = MEGD_GROUP_ID where MEGH_ISACTIVATED='Y'))group by attriborder,Attrib_pk,Col_Name,Col_UniqID,ltrim(rtrim(Col_Caption)) ,Col_DisplayType,COl_Datatype,Col_Display_Pattern, Col_Length,Col_MaxVal,Col_AllowNull,Col_AllCaps,Col_Editable,Col_ListItems,Col_SQL, Col_NoDuplicates,COL_DONTALLOWSPLCHAR, Col_Isin_BulkCondition, Col_Isin_BulkUpdate, Col_LookUpSql, Col_ListID, COL_HIDE_4_GSTUPDATE,Col_ListCol, Col_LockInEdit, Col_Defa, Col_Defa_ID, col_cant_hide,col_addin_viewquery,col_isin_bulkupdate,taborder,attriborder,COL_USERORDER order by COL_USERORDER", TransactionObj)
             Else
@@ -44,7 +41,7 @@ Partial Public Class frmUpdate
 
         If ds.Rows.Count > 0 Then
             For Each row As DataRow In ds.Rows
-                c1 = False
+                addsColumn = False
                 Dim CatName As String
                 ' This caption, stripped of brackets, is the key for every settings table below.
                 ' Category columns get a different alias, which hshCategName maps back to this
@@ -56,7 +53,7 @@ Partial Public Class frmUpdate
                     If row("Col_SQL").ToString.Contains("med_category_dtl") Then
                         catview.RowFilter = "MCH_CAT_ANAME='" & row("Col_Name") & "'"
                         If catview.Count > 0 Then
-                            c1 = True
+                            addsColumn = True
                             ' For vertical 1 under RPOS7, category 7 shows mih_generic_cat_name
                             ' but keeps the category's display name as its header.
                             If (VertID = 1 And ProdName = "RPOS7") And UCase(row("Col_Name")) = "MIH_CATEGORY_7" Then
@@ -102,7 +99,7 @@ Partial Public Class frmUpdate
                     If row("Col_SQL").ToString.Contains("med_category_dtl") Then
                         catview.RowFilter = "MCH_CAT_ANAME='" & row("Col_Name") & "'"
                         If catview.Count > 0 Then
-                            c1 = True
+                            addsColumn = True
                             If (VertID = 1 And ProdName = "RPOS7") And UCase(row("Col_Name")) = "MIH_CATEGORY_7" Then
                                 SelQry &= Space(1) & " mih_generic_cat_name as ["
                                 CatName = catview(0).Item("MCH_CAT_DISPLAY_NAME")
@@ -130,25 +127,25 @@ Partial Public Class frmUpdate
                             End If
                         End If
                     ElseIf row("col_addin_viewquery").ToString.Length > 0 Then
-                        c1 = True
-                        catList = row("col_addin_viewquery")
-                        catList = catList.Replace("param1", MstMainCol)
+                        addsColumn = True
+                        viewQry = row("col_addin_viewquery")
+                        viewQry = viewQry.Replace("param1", MstMainCol)
                         ' Only the first select expression is kept, because a subquery in the
                         ' select list may return just one column. For example, "select a, b from t
                         ' where k=param1" becomes "select a from t where k=<main col>". A "from",
                         ' in any case, must follow the comma, or Substring fails.
-                        If catList.Contains(",") Then
-                            catList = catList.Substring(0, catList.IndexOf(",")) & " " & catList.Substring(catList.IndexOf("from", StringComparison.OrdinalIgnoreCase))
+                        If viewQry.Contains(",") Then
+                            viewQry = viewQry.Substring(0, viewQry.IndexOf(",")) & " " & viewQry.Substring(viewQry.IndexOf("from", StringComparison.OrdinalIgnoreCase))
 
                         End If
-                        SelQry = SelQry & Space(1) & "(" & catList & ") as ["
+                        SelQry = SelQry & Space(1) & "(" & viewQry & ") as ["
                         CatName = row("Col_Caption")
                         CatName = CatName.Replace("[", "")
                         CatName = CatName.Replace("]", "")
                         SelQry = SelQry & CatName & "],"
                     Else
 
-                        c1 = True
+                        addsColumn = True
                         SelQry = SelQry & Space(1) & row("Col_Name") & " as ["
                         CatName = row("Col_Caption")
                         CatName = CatName.Replace("[", "")
@@ -158,8 +155,8 @@ Partial Public Class frmUpdate
                 End If
 
                 ' Outside the GST template, settings are kept only for rows that produced a grid
-                ' column (c1). In the template, every row's settings are kept.
-                If c1 = True And IsGSTupdateTemplate = False Then
+                ' column (addsColumn). In the template, every row's settings are kept.
+                If addsColumn = True And IsGSTupdateTemplate = False Then
                     hshAttribPk.Add(row("Attrib_pk"), newCatname)
                     hshgetattpk.Add(newCatname, row("Attrib_pk"))
                     hshalwNul.Add(newCatname, row("Col_AllowNull"))
@@ -198,11 +195,11 @@ Partial Public Class frmUpdate
                         hshIsbulkupdate.Add(newCatname, If(IsDBNull(row("col_isin_bulkupdate")), 1, Val(row("col_isin_bulkupdate"))))
                     End If
 
-                    ' Only a non-zero flag is stored. A caption absent from hshallowsplchar has no
+                    ' Only a non-zero flag is stored. A caption absent from hshdontallowsplchar has no
                     ' special-character limit.
                     If Not IsDBNull(row("COL_DONTALLOWSPLCHAR")) Then
                         If Val(row("COL_DONTALLOWSPLCHAR")) <> 0 Then
-                            hshallowsplchar.Add(newCatname, Val(row("COL_DONTALLOWSPLCHAR")))
+                            hshdontallowsplchar.Add(newCatname, Val(row("COL_DONTALLOWSPLCHAR")))
                         End If
                     End If
                 ElseIf IsGSTupdateTemplate Then

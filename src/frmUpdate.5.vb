@@ -269,15 +269,15 @@ Partial Public Class frmUpdate
         End Try
     End Sub
 
-    Public Sub CreateDropDownColumn(ByVal colindex As String)
+    Public Sub CreateDropDownColumn(ByVal colKey As String)
         Try
             ' The value list key is "Lst" plus the mapped column name, so two grid columns mapping
             ' to the same name share one key.
             grdData.DisplayLayout.ValueLists.Add(("Lst" & ColName))
             Dim tmpBand As UltraGridBand = grdData.DisplayLayout.Bands(0)
 
-            tmpBand.Columns(colindex).Style = ColumnStyle.DropDownList
-            tmpBand.Columns(colindex).ValueList = grdData.DisplayLayout.ValueLists("Lst" & ColName)
+            tmpBand.Columns(colKey).Style = ColumnStyle.DropDownList
+            tmpBand.Columns(colKey).ValueList = grdData.DisplayLayout.ValueLists("Lst" & ColName)
             tmpBand = Nothing
 
             Dim tmpItems As ValueListItemsCollection = grdData.DisplayLayout.ValueLists("Lst" & ColName).ValueListItems

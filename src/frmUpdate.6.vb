@@ -10,10 +10,7 @@ Imports Microsoft.VisualBasic.CompareMethod
 Partial Public Class frmUpdate
     Inherits System.Windows.Forms.Form
 
-    'global variables===========================================================================================
-
-
-    Public Sub CreateLOV(ByVal colindex As String)
+    Public Sub CreateLOV(ByVal colKey As String)
 
         Dim strSQL As String, dt As DataTable, dr As DataRow, vl As Infragistics.Win.ValueList
         Dim vallistitem As Infragistics.Win.ValueListItem, Attribnum As Integer
@@ -23,8 +20,8 @@ Partial Public Class frmUpdate
         Try
             grdData.DisplayLayout.ValueLists.Add("Lov" & ColName)
             With grdData.DisplayLayout.Bands(0)
-                .Columns(colindex).Style = ColumnStyle.DropDownList
-                .Columns(colindex).ValueList = grdData.DisplayLayout.ValueLists("Lov" & ColName)
+                .Columns(colKey).Style = ColumnStyle.DropDownList
+                .Columns(colKey).ValueList = grdData.DisplayLayout.ValueLists("Lov" & ColName)
             End With
 
             vli = grdData.DisplayLayout.ValueLists("Lov" & ColName).ValueListItems
@@ -36,7 +33,7 @@ Partial Public Class frmUpdate
                 ' The vertical ID goes in first, so the check below only meets numeric
                 ' placeholders that CInt can parse.
                 If strSQL.Contains("<<VERTICALID>>") Then
-                    strSQL = strSQL.Replace("<<VERTICALID>>", vertid).ToString
+                    strSQL = strSQL.Replace("<<VERTICALID>>", vertid)
                 End If
                 If strSQL.Contains("<<") Then
                     n = InStr(strSQL, "<<")

@@ -148,7 +148,6 @@ Partial Public Class frmUpdate
             ' Compares trimmed text against every other row, ignoring case, so "abc " and "ABC"
             ' clash. Blank cells never count as duplicates.
             If hshDup(ColName) = "Y" AndAlso strval <> suppval Then
-                Dim hsh As New Hashtable
                 Dim gd As UltraGridRow
                 For Each gd In grdData.Rows
                     If Not e.Cell.Row.Index = gd.Index And Not Trim(gd.Cells(ColName).Text) = "" And Trim(gd.Cells(ColName).Text.ToUpper) = Trim(e.Cell.Text.ToUpper) Then
@@ -230,8 +229,7 @@ Partial Public Class frmUpdate
             Dim msg As String
             ' GetChanges returns Nothing when there are no pending edits, which selects the milder
             ' prompt.
-            Dim dataSet As DataTable = dtDtl.GetChanges()
-            If dataSet Is Nothing Then
+            If dtDtl.GetChanges() Is Nothing Then
                 msg = "Do wish to refresh ?                "
             Else
                 msg = "Your changes will be ignored! wish to continue refreshing ?"
@@ -305,7 +303,7 @@ Partial Public Class frmUpdate
         hshCantHide.Clear()
         hshVwQry.Clear()
         hshIsbulkupdate.Clear()
-        hshallowsplchar.Clear()
+        hshdontallowsplchar.Clear()
         dtDtl = Nothing
     End Sub
 

@@ -398,9 +398,9 @@ Partial Public Class frmUpdate
                     End If
                 End If
             End If
-            ' For columns listed in hshallowsplchar, a character whose code is a member of
+            ' For columns listed in hshdontallowsplchar, a character whose code is a member of
             ' splchars is dropped.
-            If hshallowsplchar.ContainsKey(ColName) Then
+            If hshdontallowsplchar.ContainsKey(ColName) Then
                 If System.Enum.IsDefined(GetType(splchars), Convert.ToInt32(e.KeyChar)) Then
                     e.KeyChar = Nothing
                 End If

@@ -13,7 +13,7 @@ Partial Public Class frmUpdate
 #Region "Declarations"
 
     Private hshAttribPk As New Hashtable
-    Private hshallowsplchar As New Hashtable
+    Private hshdontallowsplchar As New Hashtable
     Private hshalwNul As New Hashtable
     ''' <summary>
     ''' Each name on this line gets its own new Hashtable, so none share an instance.
