@@ -113,34 +113,34 @@ Partial Public Class frmMatrixExtension
     ''' </summary>
     Private Sub Btnexit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Btnexit.Click
         Try
-            Dim filtercon As String = ""
+            Dim exitPrompt As String = ""
             If DtMatrix.Rows.Count > 0 Then
                 ' A change is unsaved when a row was edited and not deleted, or when a row that
                 ' existed before this session was deleted; a new row that was added and then
                 ' deleted does not count.
                 Me.DtMatrix.DefaultView.RowFilter = "(Edited=1 and isDeleted = 0) or (IsNewRow = 0 and isDeleted = 1)"
                 If DtMatrix.DefaultView.Count > 0 Then
-                    filtercon = "Your changes are not updated.." & vbNewLine & "click Yes to save and exit, " & vbNewLine & "No to exit"
+                    exitPrompt = "Your changes are not updated.." & vbNewLine & "click Yes to save and exit, " & vbNewLine & "No to exit"
                 End If
                 ' The filter is cleared right away so that the grid and later checks see every row
                 ' again.
                 DtMatrix.DefaultView.RowFilter = ""
             End If
-            If filtercon = "" Then
-                filtercon = "Do you want exit?"
+            If exitPrompt = "" Then
+                exitPrompt = "Do you want exit?"
             End If
             Dim res As DialogResult
             ' Cancel is offered only when there are unsaved changes. The default button is No, so
-            ' pressing Enter never saves or exits by accident.
-            res = MessageBox.Show(filtercon & Space(25), "Matrix Extension", IIf(filtercon <> "Do you want exit?", MessageBoxButtons.YesNoCancel, MessageBoxButtons.YesNo), MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
-            If res = DialogResult.Yes And filtercon <> "Do you want exit?" Then
+            ' pressing Enter never saves by accident.
+            res = MessageBox.Show(exitPrompt & Space(25), "Matrix Extension", IIf(exitPrompt <> "Do you want exit?", MessageBoxButtons.YesNoCancel, MessageBoxButtons.YesNo), MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
+            If res = DialogResult.Yes And exitPrompt <> "Do you want exit?" Then
                 btnUpdate_Click(sender, e)
                 Me.Close()
-            ElseIf res = DialogResult.Yes And filtercon = "Do you want exit?" Then
+            ElseIf res = DialogResult.Yes And exitPrompt = "Do you want exit?" Then
                 Me.Close()
-            ElseIf res = DialogResult.No And filtercon <> "Do you want exit?" Then
+            ElseIf res = DialogResult.No And exitPrompt <> "Do you want exit?" Then
                 Me.Close()
-            ElseIf res = DialogResult.No And filtercon = "Do you want exit?" Then
+            ElseIf res = DialogResult.No And exitPrompt = "Do you want exit?" Then
                 If GrdMatrix.Rows.Count > 0 Then
                     GrdMatrix.ActiveRow = GrdMatrix.Rows(0)
                     GrdMatrix.ActiveCell = GrdMatrix.Rows(0).Cells(2)
@@ -184,7 +184,7 @@ Partial Public Class frmMatrixExtension
         If (mode = "view") Then
             Exit Sub
         End If
-        ' The flag is true only while LoadNewCombinations runs from here.
+        ' The flag is true only while LoadNewCombinations runs.
         checkForExistence = True
         LoadNewCombinations()
         checkForExistence = False

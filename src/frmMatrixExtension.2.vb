@@ -6,7 +6,7 @@ Partial Public Class frmMatrixExtension
 
     Private WithEvents ModWndw As Form
     Private WithEvents SubModWndw As Form
-    Private b As Boolean
+    Private activatedOnce As Boolean
 
 #Region "Toolfunctions"
     Sub EnableDisbaleProgress(ByVal type As String)
@@ -57,7 +57,7 @@ Partial Public Class frmMatrixExtension
     Private Sub frmMatrixExtension_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Activated fires each time the form regains focus, so this flag limits the setup to the
         ' first activation.
-        If Not b Then
+        If Not activatedOnce Then
             Try
                 lblmsg.Text = ""
                 mode = ""
@@ -68,13 +68,13 @@ Partial Public Class frmMatrixExtension
             Catch ex As Exception
                 ' The flag is set even on failure, so a setup that threw is not retried on later
                 ' activations.
-                b = True
+                activatedOnce = True
                 MsgBox(ex.Message, MsgBoxStyle.Critical, "Matrix Extesion")
                 ErrorHandler.WriteErrorLog(ex.Message, True, "frmMatrixExtension", "frmMatrixExtension_Activated", False, "")
             Finally
                 ' This block runs after success or failure, so the resize and focus steps always
                 ' happen once.
-                b = True
+                activatedOnce = True
                 frmMatrixExtension_Resize(sender, e)
                 ' Row index 1 is the item row that GrdHeader adds second, and the focus goes to
                 ' its cell 1.

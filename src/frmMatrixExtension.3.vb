@@ -13,7 +13,7 @@ Partial Public Class frmMatrixExtension
             ' This is reset on every call. It is set True only for the duration of
             ' LoadNewCombinations.
             checkForExistence = False
-            Dim val As Boolean
+            Dim useFilter As Boolean
             Dim msg As String
 
             msg = "How do you like to load data? " & vbCrLf & _
@@ -22,7 +22,7 @@ Partial Public Class frmMatrixExtension
             "3. Click Cancel to all combination "
 
 
-            ' The choice is asked only when mode is empty. Otherwise val stays False, and the
+            ' The choice is asked only when mode is empty. Otherwise useFilter stays False, and the
             ' block at the combination step is skipped as well, so only stored rows load.
             If mode = "" Then
 
@@ -33,17 +33,17 @@ Partial Public Class frmMatrixExtension
                 ' stock records. Cancel builds every combination of the allowed category values.
                 If res = System.Windows.Forms.DialogResult.Yes Then
 
-                    val = True
+                    useFilter = True
                     realCombinations = False
 
                 ElseIf res = System.Windows.Forms.DialogResult.No Then
 
-                    val = False
+                    useFilter = False
                     realCombinations = True
 
                 ElseIf res = System.Windows.Forms.DialogResult.Cancel Then
 
-                    val = False
+                    useFilter = False
                     realCombinations = False
 
                 Else
@@ -115,8 +115,8 @@ Partial Public Class frmMatrixExtension
             Dim dcApplyOnline As New DataColumn("Applies Online", GetType(String))
             DtMatrix.Columns.Add(dcApplyOnline)
             dcApplyOnline.DefaultValue = ""
-            Dim dcValueStatus2 As New DataColumn("GST Code", GetType(Integer))
-            DtMatrix.Columns.Add(dcValueStatus2)
+            Dim dcGstCode As New DataColumn("GST Code", GetType(Integer))
+            DtMatrix.Columns.Add(dcGstCode)
 
             Dim dcHsnCode As New DataColumn("HSN code", GetType(String))
             DtMatrix.Columns.Add(dcHsnCode)
@@ -131,9 +131,9 @@ Partial Public Class frmMatrixExtension
             DtMatrix.Columns.Add(dcImagePath)
             dcImagePath.MaxLength = 200
 
-            Dim dcValueStatus As New DataColumn("Active Status", GetType(String))
-            DtMatrix.Columns.Add(dcValueStatus)
-            dcValueStatus.DefaultValue = "Yes"
+            Dim dcActiveStatus As New DataColumn("Active Status", GetType(String))
+            DtMatrix.Columns.Add(dcActiveStatus)
+            dcActiveStatus.DefaultValue = "Yes"
 
 
             ' Categories beyond the enabled count keep the default 0 and are not part of the key.
@@ -239,7 +239,7 @@ Partial Public Class frmMatrixExtension
             ' outer Catch reports it as a load failure.
             DtMatrix.PrimaryKey = dcPrimaryCol
 
-            If val = True Then
+            If useFilter = True Then
 
                 checkForExistence = True
                 LoadNewCombinations()
@@ -259,7 +259,7 @@ Partial Public Class frmMatrixExtension
                 ' itemcode is an Integer, so only a number is joined into the SQL.
                 sql = sql & " where mme_item_code = " & itemcode
 
-                Dim bof As Boolean = False
+                Dim hasStoredRows As Boolean = False
 
 
                 Dim dt As DataTable
@@ -288,10 +288,10 @@ Partial Public Class frmMatrixExtension
                         dr.Item(dcMin_inv_value) = row.Item("mme_min_value")
                         dr.Item(dcMax_inv_value) = row.Item("mme_max_value")
                         dr.Item(dcImagePath) = row.Item("mme_image_path")
-                        dr.Item(dcValueStatus2) = 0
+                        dr.Item(dcGstCode) = 0
                         ' The SQL maps null to 0, so both a null and a 0 show as "No".
                         dr.Item(dcApplyOnline) = IIf(row.Item("mme_applies_online") <> 0, "Yes", "No")
-                        dr.Item(dcValueStatus) = IIf(row.Item("mme_active_status") <> 0, "Yes", "No")
+                        dr.Item(dcActiveStatus) = IIf(row.Item("mme_active_status") <> 0, "Yes", "No")
                         ' A stored 1 is shown as "Perc" and a 2 as "Amount". Null, empty and "0"
                         ' show as blank, and any other value is kept as stored.
                         DiscType = IIf(IsDBNull(row.Item("MME_DISC_TYPE")), "", row.Item("MME_DISC_TYPE"))
@@ -331,7 +331,7 @@ Partial Public Class frmMatrixExtension
                 If mode = "" Then
                     Dim matrixItemField As String = ""
                     Dim matrixWhere As String = ""
-                    Dim cat_no As String
+                    Dim comboName As String
                     Dim cat_count As Integer = 0
                     Dim catCode As String = ""
 
@@ -438,7 +438,7 @@ Partial Public Class frmMatrixExtension
                     ' When stored rows exist, each candidate is checked against them and added
                     ' only if missing.
                     If DtMatrix.Rows.Count > 0 Then
-                        bof = True
+                        hasStoredRows = True
                     End If
                     Dim item_name As String
                     ' New rows use vbCrLf between name parts, whereas stored names from the SQL
@@ -450,7 +450,7 @@ Partial Public Class frmMatrixExtension
 
                         sql = ""
                         cat_count = 0
-                        cat_no = item_name
+                        comboName = item_name
                         Dim filtercat As String = ""
                         For i = 1 To dt_cat.Rows.Count
                             If i <> 1 Then
@@ -462,10 +462,10 @@ Partial Public Class frmMatrixExtension
                                 If rCategory(cat_count + 1) <> "" Then
                                     ' Only categories with a non-empty value name are added to the
                                     ' name. Each appears as "display name:value".
-                                    cat_no = cat_no & vbCrLf & dt_cat.Rows(i - 1)(1) & ":" & rCategory(cat_count + 1)
+                                    comboName = comboName & vbCrLf & dt_cat.Rows(i - 1)(1) & ":" & rCategory(cat_count + 1)
                                 End If
                             End If
-                            If bof = True Then
+                            If hasStoredRows = True Then
                                 If filtercat <> "" Then
                                     filtercat = filtercat & " and "
                                 End If
@@ -482,7 +482,7 @@ Partial Public Class frmMatrixExtension
                             End If
 
                         Next
-                        If bof = True Then
+                        If hasStoredRows = True Then
                             Dim drExists As DataRow()
                             ' The filter matches by the number in the aname, while the fill below
                             ' writes by sequence position k. The two agree only when the enabled
@@ -491,7 +491,7 @@ Partial Public Class frmMatrixExtension
                             If drExists.Length = 0 Then
                                 dr = DtMatrix.NewRow
                                 dr.Item(dcCode) = itemcode
-                                dr.Item(dcName) = cat_no
+                                dr.Item(dcName) = comboName
                                 j = 17
                                 For k = 1 To dt_cat.Rows.Count
                                     ' Code "catK" is written to the Cat column of position k, for
@@ -509,7 +509,7 @@ Partial Public Class frmMatrixExtension
                         Else
                             dr = DtMatrix.NewRow
                             dr.Item(dcCode) = itemcode
-                            dr.Item(dcName) = cat_no
+                            dr.Item(dcName) = comboName
                             j = 17
                             For k = 1 To dt_cat.Rows.Count
                                 If IsDBNull(rCategory("cat" & k)) = False Then

@@ -27,17 +27,17 @@ Partial Public Class frmMatrixExtension
                             GrdMatrix.PerformAction(UltraGridAction.NextCellByTab)
                             Exit Sub
                         End If
-                        Dim ss As Integer
-                        ' Finds the index of the last visible row. ss stays 0 when no row is
+                        Dim lastVisibleIndex As Integer
+                        ' Finds the index of the last visible row. It stays 0 when no row is
                         ' visible.
                         For Each r1 As UltraGridRow In GrdMatrix.Rows
                             If r1.Hidden = False Then
-                                ss = r1.Index
+                                lastVisibleIndex = r1.Index
                             End If
                         Next
                         ' On the last visible row, Enter tabs to the next cell instead of moving
                         ' down. Suppressing the key press keeps Enter from reaching the cell.
-                        If ss = GrdMatrix.ActiveCell.Row.Index Then
+                        If lastVisibleIndex = GrdMatrix.ActiveCell.Row.Index Then
                             GrdMatrix.PerformAction(UltraGridAction.NextCellByTab)
                             e.SuppressKeyPress = True
                             Exit Sub

@@ -10,9 +10,8 @@ Partial Public Class frmMatrixExtension
     End Function
 
     Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
-        Dim chk As Boolean = False
-        Dim EanCodeNeeded As New System.Text.StringBuilder
-        Dim EanCodeNotNeeded As New System.Text.StringBuilder
+        Dim editedEanCodes As New System.Text.StringBuilder
+        Dim unchangedEanCodes As New System.Text.StringBuilder
         Dim DiscType As String
         Dim dtValidation As DataTable
         Try
@@ -44,7 +43,7 @@ Partial Public Class frmMatrixExtension
             Else
                 DtMatrix.DefaultView.RowFilter = ""
             End If
-            Dim dtOtherPharmacy As DataTable = Nothing
+            Dim dtDuplicates As DataTable = Nothing
             For Each r As UltraGridRow In GrdMatrix.Rows
                 If r.Cells("Edited").Value = 1 Then
                     If IIf(IsDBNull(r.Cells("Reorder Min Qty").Value), 0, r.Cells("Reorder Min Qty").Value) > IIf(IsDBNull(r.Cells("Reorder Max Qty").Value), 0, r.Cells("Reorder Max Qty").Value) Then
@@ -75,21 +74,21 @@ Partial Public Class frmMatrixExtension
                         GrdMatrix.Focus()
                         Exit Sub
                     ElseIf r.Cells("Ean Code").Text.Trim <> "" Then
-                        If GrdMatrix.Rows.IndexOf(r) <> 0 AndAlso EanCodeNeeded.ToString <> "" Then EanCodeNeeded.Append(",")
-                        EanCodeNeeded.AppendFormat("'{0}'", EscapeSqlText(Trim(r.Cells("Ean code").Text.ToUpper)))
+                        If GrdMatrix.Rows.IndexOf(r) <> 0 AndAlso editedEanCodes.ToString <> "" Then editedEanCodes.Append(",")
+                        editedEanCodes.AppendFormat("'{0}'", EscapeSqlText(Trim(r.Cells("Ean code").Text.ToUpper)))
                     End If
                 Else
                     If r.Cells("Ean Code").Text.Trim <> "" Then
-                        If GrdMatrix.Rows.IndexOf(r) <> 0 AndAlso EanCodeNotNeeded.ToString <> "" Then EanCodeNotNeeded.Append(",")
-                        EanCodeNotNeeded.AppendFormat("'{0}'", EscapeSqlText(Trim(r.Cells("Ean code").Text.ToUpper)))
+                        If GrdMatrix.Rows.IndexOf(r) <> 0 AndAlso unchangedEanCodes.ToString <> "" Then unchangedEanCodes.Append(",")
+                        unchangedEanCodes.AppendFormat("'{0}'", EscapeSqlText(Trim(r.Cells("Ean code").Text.ToUpper)))
                     End If
                 End If
                 If r.Cells("Ean Code").Text.Trim <> "" Then
-                    Dim sqlOtherPharmacy As String = "select mme_eancode as [EAN Code],mme_item_code as [Item Code],'The given eancode is already available in Matrix Vs Eancode.' as [Duplicated In] from med_matrix_eancode where mme_item_code=" & r.Cells("code").Value & " and mme_eancode='" & EscapeSqlText(r.Cells("Ean Code").Text.Trim) & "' and mme_selling_rate<>0 group by mme_item_code,mme_eancode"
-                    Dim dt As DataTable = Con.GetDataTable(sqlOtherPharmacy, Nothing)
+                    Dim sqlMatrixEancode As String = "select mme_eancode as [EAN Code],mme_item_code as [Item Code],'The given eancode is already available in Matrix Vs Eancode.' as [Duplicated In] from med_matrix_eancode where mme_item_code=" & r.Cells("code").Value & " and mme_eancode='" & EscapeSqlText(r.Cells("Ean Code").Text.Trim) & "' and mme_selling_rate<>0 group by mme_item_code,mme_eancode"
+                    Dim dt As DataTable = Con.GetDataTable(sqlMatrixEancode, Nothing)
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-                        If dtOtherPharmacy Is Nothing Then dtOtherPharmacy = dt.Clone()
-                        dtOtherPharmacy.Merge(dt)
+                        If dtDuplicates Is Nothing Then dtDuplicates = dt.Clone()
+                        dtDuplicates.Merge(dt)
 
                     End If
                 End If
@@ -97,7 +96,7 @@ Partial Public Class frmMatrixExtension
 
             dtValidation = Con.GetDataTable("select MDV_TABLE,MDV_MAIN_COL,MDV_TRANSACTION_NAME,MDV_REF_COL from [MED_DUPLICATE_VALIDATION] where MDV_ID = 1 order by MDV_SLNO", Nothing)
             If dtValidation IsNot Nothing Then
-                Dim sql As New System.Text.StringBuilder
+                Dim unionSql As New System.Text.StringBuilder
                 Dim tblName, transName, mainCol, refCol As String
                 Dim dt As DataTable = Nothing
                 For Each drVal As DataRow In dtValidation.Rows
@@ -105,31 +104,31 @@ Partial Public Class frmMatrixExtension
                     mainCol = drVal("MDV_MAIN_COL")
                     refCol = drVal("MDV_REF_COL")
                     transName = drVal("MDV_TRANSACTION_NAME")
-                    If EanCodeNeeded.ToString <> "" Then
-                        dt = Con.GetDataTable("select " & mainCol & " as [EAN Code]," & refCol & " as [Item Code],'" & transName & "' as [Duplicated In] from " & tblName & " where " & mainCol & " in (" & EanCodeNeeded.ToString & ") " & IIf(tblName.ToUpper = "MED_MATRIX_EANCODE", " and mme_selling_rate<>0 ", "") & " group by " & mainCol & "," & refCol & "", Nothing)
+                    If editedEanCodes.ToString <> "" Then
+                        dt = Con.GetDataTable("select " & mainCol & " as [EAN Code]," & refCol & " as [Item Code],'" & transName & "' as [Duplicated In] from " & tblName & " where " & mainCol & " in (" & editedEanCodes.ToString & ") " & IIf(tblName.ToUpper = "MED_MATRIX_EANCODE", " and mme_selling_rate<>0 ", "") & " group by " & mainCol & "," & refCol & "", Nothing)
                         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                             ' Only the rows of other items are duplicates.
                             For Each own As DataRow In dt.Select("[Item Code] = " & GrdMatrix.Rows(0).Cells("code").Value)
                                 dt.Rows.Remove(own)
                             Next
                             If dt.Rows.Count > 0 Then
-                                If dtOtherPharmacy Is Nothing Then dtOtherPharmacy = dt.Clone()
-                                dtOtherPharmacy.Merge(dt)
+                                If dtDuplicates Is Nothing Then dtDuplicates = dt.Clone()
+                                dtDuplicates.Merge(dt)
                             End If
                         End If
                     End If
                     dt = Nothing
-                    If dtValidation.Rows.IndexOf(drVal) <> 0 Then sql.Append(" union all ")
-                    If EanCodeNotNeeded.ToString <> "" Then
-                        sql.Append("select " & mainCol & " as [EAN Code]," & refCol & " as [Item Code],'" & transName & "' as [Duplicated In] from " & tblName & " where " & mainCol & " in (" & EanCodeNotNeeded.ToString & ")")
+                    If dtValidation.Rows.IndexOf(drVal) <> 0 Then unionSql.Append(" union all ")
+                    If unchangedEanCodes.ToString <> "" Then
+                        unionSql.Append("select " & mainCol & " as [EAN Code]," & refCol & " as [Item Code],'" & transName & "' as [Duplicated In] from " & tblName & " where " & mainCol & " in (" & unchangedEanCodes.ToString & ")")
                         If tblName.ToUpper = "MED_MATRIX_EXTN" Or tblName.ToUpper = "MED_MATRIX_EANCODE" Then
-                            sql.Append(" and MME_ITEM_CODE <> " & GrdMatrix.Rows(0).Cells("code").Value)
+                            unionSql.Append(" and MME_ITEM_CODE <> " & GrdMatrix.Rows(0).Cells("code").Value)
                         End If
                     End If
                 Next
 
-                If EanCodeNotNeeded.ToString <> "" Then
-                    Dim DtDuplicate As DataTable = Con.GetDataTable("select a.[EAN Code] from (" & sql.ToString & ") a group by [EAN Code] having count([Ean code]) > 0", Nothing)
+                If unchangedEanCodes.ToString <> "" Then
+                    Dim DtDuplicate As DataTable = Con.GetDataTable("select a.[EAN Code] from (" & unionSql.ToString & ") a group by [EAN Code] having count([Ean code]) > 0", Nothing)
                     Dim DuplicateCode As New System.Text.StringBuilder
                     If DtDuplicate IsNot Nothing AndAlso DtDuplicate.Rows.Count > 0 Then
                         For Each dr As DataRow In DtDuplicate.Rows
@@ -137,16 +136,16 @@ Partial Public Class frmMatrixExtension
                             DuplicateCode.Append("'" & EscapeSqlText(dr("EAN Code").ToString) & "'")
                         Next
                         dt = Nothing
-                        dt = Con.GetDataTable("select a.[EAN Code],a.[Item Code],[Duplicated in] from (" & sql.ToString & ") a where a.[ean code] in (" & DuplicateCode.ToString & ")", Nothing)
+                        dt = Con.GetDataTable("select a.[EAN Code],a.[Item Code],[Duplicated in] from (" & unionSql.ToString & ") a where a.[ean code] in (" & DuplicateCode.ToString & ")", Nothing)
                         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-                            If dtOtherPharmacy Is Nothing Then dtOtherPharmacy = dt.Clone()
-                            dtOtherPharmacy.Merge(dt, True, MissingSchemaAction.Ignore)
+                            If dtDuplicates Is Nothing Then dtDuplicates = dt.Clone()
+                            dtDuplicates.Merge(dt, True, MissingSchemaAction.Ignore)
                         End If
                     End If
                 End If
 
-                If dtOtherPharmacy IsNot Nothing AndAlso dtOtherPharmacy.Rows.Count > 0 Then
-                    DuplicateEancode.UltraGrid1.DataSource = dtOtherPharmacy
+                If dtDuplicates IsNot Nothing AndAlso dtDuplicates.Rows.Count > 0 Then
+                    DuplicateEancode.UltraGrid1.DataSource = dtDuplicates
                     DuplicateEancode.Show()
                     Exit Sub
                 End If
@@ -159,7 +158,6 @@ Partial Public Class frmMatrixExtension
             End If
             Cursor = Cursors.WaitCursor
             TransactionObj = Con.BeginTransaction
-            chk = True
             Con.ExecuteQry("update MED_MATRIX_EXTN set MME_CAT1 = 0 where MME_CAT1 is null", False, TransactionObj, 30000)
             Con.ExecuteQry("update MED_MATRIX_EXTN set MME_CAT2 = 0 where MME_CAT2 is null", False, TransactionObj, 30000)
             Con.ExecuteQry("update MED_MATRIX_EXTN set MME_CAT3 = 0 where MME_CAT3 is null", False, TransactionObj, 30000)

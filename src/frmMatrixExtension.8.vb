@@ -64,12 +64,9 @@ Partial Public Class frmMatrixExtension
     Public Sub LoadNewCombinations()
         Dim ds As UltraDataSource = New UltraDataSource()
         Dim lblLoading As UltraLabel
-        Dim row As Integer = 0
-        Dim col As Integer = 1
         Dim pan1 As UltraPanel
         Dim itmname As String
 
-        Dim srno As Integer = 3
 
         If mode = "view" Then Exit Sub
 

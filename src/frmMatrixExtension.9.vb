@@ -20,25 +20,25 @@ Partial Public Class frmMatrixExtension
                 Dim dtExist As DataTable
                 Dim flag As Boolean
                 Dim CatCombination As String
-                Dim ItmCat As String
-                Dim CatCom1() As String
-                Dim CatCom2 As DictionaryEntry
-                Dim TotCom As String
+                Dim itemName As String
+                Dim catCodes() As String
+                Dim comboEntry As DictionaryEntry
+                Dim comboLabel As String
 
                 Dim countCom As Integer
                 Dim categ As Integer
-                Dim hidCol As Integer
+                Dim passCount As Integer
                 Dim cntr As Integer
 
-                Dim TotItemCount As Integer
+                Dim resultSlot As Integer
 
                 CatCombination = ""
-                TotCom = ""
+                comboLabel = ""
 
                 CatCnt = 0
                 categ = 0
                 cntr = 1
-                TotItemCount = TotCatCount
+                resultSlot = TotCatCount
                 dtExist = New DataTable
 
                 If checkForExistence = True Then
@@ -96,9 +96,7 @@ Partial Public Class frmMatrixExtension
                         Exit Sub
                     End If
                 Next
-                Dim lbl As Infragistics.Win.Misc.UltraLabel
                 Dim Ultrapanel As Infragistics.Win.Misc.UltraPanel
-                lbl = CType(ModWndw.Controls("lblmsg"), Infragistics.Win.Misc.UltraLabel)
                 Ultrapanel = CType(ModWndw.Controls("pan1"), Infragistics.Win.Misc.UltraPanel)
                 Ultrapanel.ClientArea.Controls("lblmsg").Visible = True
                 Ultrapanel.ClientArea.Controls("btnOk").Visible = False
@@ -121,9 +119,9 @@ Partial Public Class frmMatrixExtension
                 ' categories holding 2, 3 and 2 values, slot 3 gets 6 pairs and slot 4 gets 12
                 ' combinations, so CatCom must hold at least 2 * TotCatCount - 1 tables.
                 For j = 0 To TotCatCount
-                    If TotItemCount >= TotCatCount Then
-                        CatCom(TotItemCount) = New Hashtable
-                        CatCom(TotItemCount).Clear()
+                    If resultSlot >= TotCatCount Then
+                        CatCom(resultSlot) = New Hashtable
+                        CatCom(resultSlot).Clear()
                     End If
 
                     For Each v In CatCom(categ).Keys
@@ -138,11 +136,11 @@ Partial Public Class frmMatrixExtension
                                 ' 2 after the first pass and by 1 after each later one to keep the
                                 ' header index in step.
                                 If j = 0 Then
-                                    TotCom = cathdr1(CatCnt, 1) + ":" + v.ToString
-                                    TotCom = TotCom + vbCrLf + cathdr1(CatCnt + 1, 1) + ":" + w.ToString
+                                    comboLabel = cathdr1(CatCnt, 1) + ":" + v.ToString
+                                    comboLabel = comboLabel + vbCrLf + cathdr1(CatCnt + 1, 1) + ":" + w.ToString
 
                                 Else
-                                    TotCom = v.ToString + vbCrLf + cathdr1(CatCnt, 1) + ":" + w.ToString
+                                    comboLabel = v.ToString + vbCrLf + cathdr1(CatCnt, 1) + ":" + w.ToString
 
                                 End If
 
@@ -150,7 +148,7 @@ Partial Public Class frmMatrixExtension
                                 ' The key is the display text and the value is the comma-joined
                                 ' category codes. Hashtable.Add throws on a repeated key, which
                                 ' ends the load through the outer Catch.
-                                CatCom(TotItemCount).Add(TotCom, CatCombination)
+                                CatCom(resultSlot).Add(comboLabel, CatCombination)
 
 
                             Next
@@ -158,20 +156,20 @@ Partial Public Class frmMatrixExtension
                         Else
                             CatCombination = CatCom(categ).Item(v)
                             If j = 0 Then
-                                TotCom = cathdr1(CatCnt, 1) + ":" + v.ToString
+                                comboLabel = cathdr1(CatCnt, 1) + ":" + v.ToString
                             Else
-                                TotCom = v.ToString
+                                comboLabel = v.ToString
                             End If
 
-                            CatCom(TotItemCount).Add(TotCom, CatCombination)
+                            CatCom(resultSlot).Add(comboLabel, CatCombination)
 
                         End If
 
                     Next
 
 
-                    categ = TotItemCount
-                    TotItemCount = TotItemCount + 1
+                    categ = resultSlot
+                    resultSlot = resultSlot + 1
                     cntr = cntr + 1
                     If j = 0 Then
                         CatCnt = CatCnt + 2
@@ -179,26 +177,26 @@ Partial Public Class frmMatrixExtension
                         CatCnt = CatCnt + 1
                     End If
 
-                    hidCol = hidCol + 1
+                    passCount = passCount + 1
                     ' Stops after TotCatCount - 1 passes, or after one pass for a single category,
-                    ' so TotItemCount - 1 points at the last result slot.
-                    If hidCol > TotCatCount - 2 Then
+                    ' so resultSlot - 1 points at the last result slot.
+                    If passCount > TotCatCount - 2 Then
                         Exit For
                     End If
                 Next
 
 
-                If CatCom(TotItemCount - 1).Count > 0 Then
-                    ItmCat = Con.GetValueFromTbl("select mih_item_name from med_item_hdr with (nolock) where mih_item_code=" & GrdHead.Rows(1).Cells(2).Value, True, Nothing, 30)
+                If CatCom(resultSlot - 1).Count > 0 Then
+                    itemName = Con.GetValueFromTbl("select mih_item_name from med_item_hdr with (nolock) where mih_item_code=" & GrdHead.Rows(1).Cells(2).Value, True, Nothing, 30)
 
                     ' Hashtable enumeration order is not defined, so grid rows need not follow the
                     ' order of the selected values.
-                    For Each kvp As Object In CatCom(TotItemCount - 1)
-                        CatCom2 = CType(kvp, DictionaryEntry)
+                    For Each kvp As Object In CatCom(resultSlot - 1)
+                        comboEntry = CType(kvp, DictionaryEntry)
                         Dim row As DataRow
                         row = DtMatrix.NewRow()
                         row("code") = GrdHead.Rows(1).Cells(2).Value
-                        row("name") = ItmCat + vbCrLf & CatCom2.Key
+                        row("name") = itemName + vbCrLf & comboEntry.Key
                         Dim catIndx As Integer
                         Dim readItm As Integer
                         readItm = 17
@@ -208,29 +206,29 @@ Partial Public Class frmMatrixExtension
                         sqlFilter = " MME_ITEM_CODE = " & GrdHead.Rows(1).Cells(2).Value
                         ' The codes follow the order of the non-empty headers in cathdr1, which
                         ' ptr1 tracks. A code containing a comma would shift every later category.
-                        CatCom1 = Regex.Split(CType(CatCom2.Value, String), ",")
+                        catCodes = Regex.Split(CType(comboEntry.Value, String), ",")
                         Dim ptr1 As Integer
-                        Dim recNum As String
-                        Dim liNo As Integer
+                        Dim catAName As String
+                        Dim catNo As Integer
                         ptr1 = 0
                         catIndx = 0
                         Do Until catIndx > 9
                             If cathdr1(catIndx, 0) <> "" Then
 
-                                recNum = cathdr1(catIndx, 0)
+                                catAName = cathdr1(catIndx, 0)
                                 ' Names shorter than 15 characters are read as ending in a
                                 ' one-digit number, and longer ones as ending in two digits.
-                                If recNum.Length < 15 Then
-                                    liNo = Val(recNum.Substring(recNum.Length - 1, 1))  'cat1
+                                If catAName.Length < 15 Then
+                                    catNo = Val(catAName.Substring(catAName.Length - 1, 1))  'cat1
                                 Else
-                                    liNo = Val(recNum.Substring(recNum.Length - 2, 2))  'cat10
+                                    catNo = Val(catAName.Substring(catAName.Length - 2, 2))  'cat10
                                 End If
                                 ' The code for category n lands in column 17 + 2n, e.g. 19 for
                                 ' cat1 and 37 for cat10, so DtMatrix must keep that column layout.
-                                row(readItm + liNo + (liNo * 1)) = CatCom1(ptr1)
+                                row(readItm + catNo + (catNo * 1)) = catCodes(ptr1)
                                 ' Codes go unquoted into the DataTable filter, so they must be
                                 ' numeric.
-                                sqlFilter = sqlFilter & " AND MME_CAT" & liNo & "=" & CatCom1(ptr1)
+                                sqlFilter = sqlFilter & " AND MME_CAT" & catNo & "=" & catCodes(ptr1)
                                 ptr1 = ptr1 + 1
                             End If
 
@@ -238,7 +236,7 @@ Partial Public Class frmMatrixExtension
                             catIndx = catIndx + 1
                         Loop
                         Dim dr As DataRow()
-                        Dim code As String
+                        Dim discType As String
                         ' Without the existence check dtExist has no columns, and every combination is new.
                         dr = If(checkForExistence, dtExist.Select(sqlFilter), New DataRow() {})
 
@@ -266,15 +264,15 @@ Partial Public Class frmMatrixExtension
 
                             ' A null or 0 discount type shows blank, 1 shows Perc and 2 shows
                             ' Amount; any other value is shown as stored.
-                            code = IIf(IsDBNull(rw("MME_DISC_TYPE")), "", rw("MME_DISC_TYPE"))
-                            If code = "" Or code = "0" Then
-                                code = ""
-                            ElseIf code = 1 Then
-                                code = "Perc"
-                            ElseIf code = 2 Then
-                                code = "Amount"
+                            discType = IIf(IsDBNull(rw("MME_DISC_TYPE")), "", rw("MME_DISC_TYPE"))
+                            If discType = "" Or discType = "0" Then
+                                discType = ""
+                            ElseIf discType = 1 Then
+                                discType = "Perc"
+                            ElseIf discType = 2 Then
+                                discType = "Amount"
                             End If
-                            row("Disc Type") = code
+                            row("Disc Type") = discType
                             row("Disc Value") = rw("MME_DISC_VALUE")
                             row("Ean code") = rw("MME_EANCODE")
 
@@ -321,8 +319,7 @@ Partial Public Class frmMatrixExtension
         FormatGridLayout(GrdHead, False, False, False, True, False, False, False, True, False, False)
         With GrdHead
             .Rows(0).Cells(1).SetValue(Con.GetValueFromTbl("select MTM_TYPE_code from med_type_master where mtm_type_active ='Y'", True, Nothing, 30), False)
-            Dim dt As New DataTable
-            dt = Con.GetDataTable("select MTM_TYPE_NAME,MTM_TYPE_CODE from  med_type_master where mtm_type_active ='Y'", Nothing)
+            Dim dt As DataTable = Con.GetDataTable("select MTM_TYPE_NAME,MTM_TYPE_CODE from  med_type_master where mtm_type_active ='Y'", Nothing)
             If dt.Rows.Count > 0 Then
                 .Rows(0).Cells(1).Value = dt.Rows(0)(0)
                 .Rows(0).Cells(2).Value = dt.Rows(0)(1)
@@ -390,12 +387,12 @@ Partial Public Class frmMatrixExtension
             Dim grd As UltraGrid
             grd = New UltraGrid
             grd.Name = "GrdVw"
-            Dim dtVend As DataTable
-            dtVend = Con.GetDataTable(sql, Nothing)
-            grd.DataSource = dtVend
+            Dim dtTypes As DataTable
+            dtTypes = Con.GetDataTable(sql, Nothing)
+            grd.DataSource = dtTypes
 
             ' With no rows the method exits before a new window is built.
-            If dtVend.Rows.Count = 0 Then
+            If dtTypes.Rows.Count = 0 Then
                 MsgBox("No records found", MsgBoxStyle.Exclamation, "Matrix extension")
                 Exit Sub
             End If
