@@ -139,10 +139,6 @@ Namespace Infragistics.Win.UltraWinGrid
             End Set
         End Property
 
-        Public Sub SetDataBinding(dataSource As Object, dataMember As String)
-            Bind(dataSource)
-        End Sub
-
         Private Shared Function TableOf(source As Object) As DataTable
             If source Is Nothing Then Return Nothing
             If TypeOf source Is DataTable Then Return CType(source, DataTable)
@@ -810,10 +806,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 Return mUpdating > 0
             End Get
         End Property
-
-        Public Sub Rebind()
-            Bind(mDataSource)
-        End Sub
 
         ''' <summary>Asks for the view to be rebuilt from the model (soon, on the UI thread).</summary>
         Friend Sub RequestSync(columns As Boolean)

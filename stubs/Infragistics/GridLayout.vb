@@ -169,7 +169,7 @@ Namespace Infragistics.Win.UltraWinGrid
 
         Friend Sub New(grid As UltraGrid)
             Me.Grid = grid
-            mBands = New BandsCollection(Me)
+            mBands = New BandsCollection()
             mBands.List.Add(New UltraGridBand(Me))
             Reset()
         End Sub
@@ -348,10 +348,6 @@ Namespace Infragistics.Win.UltraWinGrid
     Public Class BandsCollection
         Implements IEnumerable
         Friend ReadOnly List As New List(Of UltraGridBand)
-        Private ReadOnly mLayout As UltraGridLayout
-        Friend Sub New(layout As UltraGridLayout)
-            mLayout = layout
-        End Sub
         Default Public ReadOnly Property Item(index As Integer) As UltraGridBand
             Get
                 Return List(index)
@@ -821,12 +817,6 @@ Namespace Infragistics.Win.UltraWinGrid
             End Get
         End Property
 
-        Friend ReadOnly Property IsDropDown As Boolean
-            Get
-                Return mValueList IsNot Nothing AndAlso Not IsCheckBox
-            End Get
-        End Property
-
         Friend ReadOnly Property IsNumeric As Boolean
             Get
                 Select Case mStyle
@@ -1114,7 +1104,7 @@ Namespace Infragistics.Win.UltraWinGrid
             Return mList.ToList().GetEnumerator()
         End Function
 
-        ''' <summary>The action of the first mapping that fits the key, the state and the modifier keys.</summary>
+        ''' <summary>The first mapping that fits the key, the state and the modifier keys, or Nothing.</summary>
         Friend Function Find(key As Keys, state As UltraGridState, special As SpecialKeys) As GridKeyActionMapping
             For Each m As GridKeyActionMapping In mList
                 If m.KeyCode <> key Then Continue For

@@ -77,10 +77,6 @@ Namespace Infragistics.Win.UltraWinGrid
             Return List.IndexOf(row)
         End Function
 
-        Public Function GetRowWithListIndex(listIndex As Integer) As UltraGridRow
-            Return List.FirstOrDefault(Function(r) r.ListIndex = listIndex)
-        End Function
-
         Public Sub Refresh(action As Integer)
             Grid.RequestSync(False)
         End Sub
@@ -143,19 +139,6 @@ Namespace Infragistics.Win.UltraWinGrid
             End Get
         End Property
 
-        Public ReadOnly Property ListIndex As Integer
-            Get
-                If DataRow Is Nothing Then Return -1
-                Return DataRow.Table.Rows.IndexOf(DataRow)
-            End Get
-        End Property
-
-        Public ReadOnly Property ListObject As Object
-            Get
-                Return DataRow
-            End Get
-        End Property
-
         Public ReadOnly Property Band As UltraGridBand
             Get
                 Return Grid.DisplayLayout.Bands(0)
@@ -171,24 +154,6 @@ Namespace Infragistics.Win.UltraWinGrid
         Public Overridable ReadOnly Property IsFilterRow As Boolean
             Get
                 Return False
-            End Get
-        End Property
-
-        Public ReadOnly Property IsDataRow As Boolean
-            Get
-                Return Not IsFilterRow
-            End Get
-        End Property
-
-        Public ReadOnly Property IsGroupByRow As Boolean
-            Get
-                Return False
-            End Get
-        End Property
-
-        Public ReadOnly Property IsActiveRow As Boolean
-            Get
-                Return Grid.ActiveRow Is Me
             End Get
         End Property
 
@@ -339,8 +304,7 @@ Namespace Infragistics.Win.UltraWinGrid
         End Property
 
         Friend Overrides Function GetValue(column As UltraGridColumn) As Object
-            Dim v As Object = Cells(column).UnboundValue
-            Return If(v, DBNull.Value)
+            Return If(Cells(column).UnboundValue, DBNull.Value)
         End Function
 
         ''' <summary>A value typed in the filter row becomes the column's filter (starts with).</summary>
@@ -530,12 +494,6 @@ Namespace Infragistics.Win.UltraWinGrid
         ' An editor control for this cell; a date editor makes the cell take dates.
         Public Property EditorComponent As Object
 
-        Public ReadOnly Property IsFilterRowCell As Boolean
-            Get
-                Return mRow.IsFilterRow
-            End Get
-        End Property
-
         ''' <summary>The activation of the cell with its column's and the grid's.</summary>
         Friend ReadOnly Property ResolvedActivation As Activation
             Get
@@ -543,12 +501,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 Dim a As Activation = mColumn.ResolvedActivation
                 If mActivation > a Then a = mActivation
                 Return a
-            End Get
-        End Property
-
-        Public ReadOnly Property IsActiveCell As Boolean
-            Get
-                Return Grid.ActiveCell Is Me
             End Get
         End Property
 
@@ -586,24 +538,6 @@ Namespace Infragistics.Win.UltraWinGrid
             Set(value As Integer)
                 EditorResolved.SelectionStart = value
                 EditorResolved.SelectionLength = 0
-            End Set
-        End Property
-
-        Public Property SelLength As Integer
-            Get
-                Return EditorResolved.SelectionLength
-            End Get
-            Set(value As Integer)
-                EditorResolved.SelectionLength = value
-            End Set
-        End Property
-
-        Public Property SelText As String
-            Get
-                Return EditorResolved.SelectedText
-            End Get
-            Set(value As String)
-                EditorResolved.SelectedText = value
             End Set
         End Property
 
@@ -809,10 +743,6 @@ Namespace Infragistics.Win.UltraWinGrid
                 c.UnboundValue = Nothing
             Next
             mGrid.FiltersChanged()
-        End Sub
-
-        Friend Sub Clear()
-            mFilters.Clear()
         End Sub
 
         Friend Function Passes(row As UltraGridRow) As Boolean

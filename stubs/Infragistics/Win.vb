@@ -327,14 +327,6 @@ Namespace Infragistics.Win
                 TextHAlign = CType([Enum].Parse(GetType(HAlign), value, True), HAlign)
             End Set
         End Property
-        Public Property TextVAlignAsString As String
-            Get
-                Return mVAlign.ToString()
-            End Get
-            Set(value As String)
-                TextVAlign = CType([Enum].Parse(GetType(VAlign), value, True), VAlign)
-            End Set
-        End Property
 
         Public Property BackGradientStyle As GradientStyle
         Public Property BackGradientAlignment As GradientAlignment
