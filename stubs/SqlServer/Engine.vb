@@ -74,7 +74,7 @@ Class Catalog
                     For Each r In s.Execute(batch)
                         If r.Kind = "error" Then
                             failed += 1
-                            Console.Error.WriteLine("script batch " & n & ": " & r.Message & " :: " & Left1(batch))
+                            Console.Error.WriteLine("script batch " & n & ": " & r.Message & " :: " & Excerpt(batch))
                         End If
                     Next
                 Next
@@ -93,7 +93,7 @@ Class Catalog
         Path = real
     End Sub
 
-    Private Shared Function Left1(s As String) As String
+    Private Shared Function Excerpt(s As String) As String
         s = s.Trim().Replace(vbCr, "").Replace(vbLf, " ")
         Return If(s.Length > 120, s.Substring(0, 120) & "...", s)
     End Function
@@ -321,7 +321,7 @@ Class DbSession
                 Next
                 decls.Add(d)
                 Dim name = r.GetName(i)
-                res.Columns.Add(New Column With {.Name = If(name = "__noname", "", name)})
+                res.Columns.Add(New Column With {.Name = If(name = Translator.Noname, "", name)})
             Next
             While r.Read()
                 Dim row(r.FieldCount - 1) As Object

@@ -1,5 +1,5 @@
 ' Stands in for SQL Server: turns the T-SQL that the program and its database script send into
-' SQLite SQL (tokenizer, statement splitting and the rewrites listed in the README).
+' SQLite SQL (tokenizer, statement splitting and the rewrites of Common and RewriteCall).
 Imports System.Text.RegularExpressions
 
 Enum TK
@@ -73,7 +73,7 @@ Module Translator
         "insert", "into", "values", "update", "set", "delete", "create", "table", "view", "function", "exists", "like", "between",
         "asc", "desc", "with", "returns", "return", "begin", "primary", "key", "default", "constraint", "except", "intersect", "limit"}
 
-    Const Noname As String = "__noname"
+    Friend Const Noname As String = "__noname"
 
     ' ---------- tokenizer ----------
     Function Tokenize(sql As String) As List(Of Tok)

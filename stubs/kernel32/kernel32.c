@@ -1,4 +1,4 @@
-/* Stand-in for the INI-file calls of Windows' kernel32.dll (the one non-VB file of the project).
+/* Stand-in for the INI-file calls of Windows' kernel32.dll (the one C file of the project).
    Built into libkernel32.so beside TORREVAN.exe so that Mono finds the calls that the code
    declares from "kernel32": GetPrivateProfileString and WritePrivateProfileStringW, whose
    strings Mono passes as UTF-8 (Declare Auto and Declare Unicode alike). Windows behaviour: sections and keys
