@@ -125,7 +125,7 @@ Public Class MatrixExtensionTests
                    Assert.Equal(3, f.GrdMatrix.Rows.Cast(Of UltraGridRow)().Count(Function(r) CInt(r.Cells("IsNewRow").Value) = 0))
                End Sub)
     End Sub
-    ' In the category list: the ticks after each key, then Enter (or Esc) on it.
+    ' The ticks of a category list's rows, one digit each (1 ticked, 0 not).
     Private Shared Function Ticks(ByVal g As UltraGrid) As String
         Return String.Join("", g.Rows.Cast(Of UltraGridRow)().Select(Function(r) CStr(CInt(r.Cells(0).Value))))
     End Function
@@ -248,10 +248,10 @@ Public Class MatrixExtensionTests
                    IO.File.WriteAllText(img, "")
                    Ui.AnswerFileDialog("Open", img)
                    f.GrdMatrix.ActiveCell = Cell(f, 2, "Image Path")
-                   Dim grid = GetType(UltraGrid)
-                   Dim rowsSeen = CType(grid.GetField("mVisibleRows", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f.GrdMatrix), IList)
-                   Dim colsSeen = CType(grid.GetField("mVisibleCols", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f.GrdMatrix), IList)
-                   grid.GetMethod("ViewCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.GrdMatrix, {rowsSeen.IndexOf(f.GrdMatrix.Rows(2)), colsSeen.IndexOf(Cell(f, 2, "Image Path").Column)})
+                   Dim gridType = GetType(UltraGrid)
+                   Dim rowsSeen = CType(gridType.GetField("mVisibleRows", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f.GrdMatrix), IList)
+                   Dim colsSeen = CType(gridType.GetField("mVisibleCols", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f.GrdMatrix), IList)
+                   gridType.GetMethod("ViewCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.GrdMatrix, {rowsSeen.IndexOf(f.GrdMatrix.Rows(2)), colsSeen.IndexOf(Cell(f, 2, "Image Path").Column)})
                    Ui.Pump()
                    Assert.Equal("tshirt.JPG", Cell(f, 2, "Image Path").Value)
                    Assert.Equal(1, Cell(f, 2, "Edited").Value)
